@@ -1,0 +1,122 @@
+using System;
+using System.Windows.Forms;
+
+internal partial class BookmarkPane: System.Windows.Forms.UserControl
+{
+
+    internal @as BookmarkPanel
+    {
+        get
+        {
+            return bookmarkPanel;
+        }
+    }
+
+    /// <summary>
+    /// If setup throws, the partly built control is disposed before the exception propagates, so no
+    /// handles leak.
+    /// </summary>
+    internal BookmarkPane(Evviria.PDF.Viewer.PdfViewer pdfViewer, Evviria.PDF.Viewer.PdfNavigationPanel pdfNavigationPanel)
+    {
+        var succeeded = false;
+        try
+        {
+            viewer = pdfViewer;
+            navigationPanel = pdfNavigationPanel;
+            a();
+            succeeded = true;
+        }
+        finally
+        {
+            if (!succeeded)
+                base.Dispose(true);
+        }
+    }
+
+    internal System.Windows.Forms.VScrollBar VerticalScrollBar
+    {
+        get
+        {
+            return verticalScrollBar;
+        }
+    }
+
+    internal System.Windows.Forms.HScrollBar HorizontalScrollBar
+    {
+        get
+        {
+            return horizontalScrollBar;
+        }
+    }
+
+    /// <summary>
+    /// Fixed at 15 pixels, matching the static scrollBarSize used for right-to-left positioning.
+    /// </summary>
+    internal int ScrollBarSize
+    {
+        get
+        {
+            return 15;
+        }
+    }
+
+    internal void HandleLayoutChanged(object sender, System.EventArgs e)
+    {
+        a(sender, e);
+    }
+
+
+    private @as bookmarkPanel;
+
+    private System.Windows.Forms.HScrollBar horizontalScrollBar;
+
+    private System.Windows.Forms.VScrollBar verticalScrollBar;
+
+    private Evviria.PDF.Viewer.PdfViewer viewer;
+
+    private Evviria.PDF.Viewer.PdfNavigationPanel navigationPanel;
+
+    private int scrollOffset;
+
+    private void IgnoreEvent(object sender, System.EventArgs e)
+    {
+    }
+
+    /// <summary>
+    /// Moves the panel opposite to the scroll value; errors are reported to the viewer instead of
+    /// escaping the scroll event.
+    /// </summary>
+    private void HandleHorizontalScroll(object sender, System.Windows.Forms.ScrollEventArgs e)
+    {
+        try
+        {
+            this.scrollOffset = e.NewValue;
+            if (RightToLeft == System.Windows.Forms.RightToLeft.Yes)
+            {
+                // In right-to-left layout the panel is anchored from the right: with scrollBarSize
+                // 15, panel width 300, LargeChange 100 and offset 20, x = 100 + 20 + 15 - 300 =
+                // -165.
+                int xpos = scrollBarSize - bookmarkPanel.Width;
+                var location = new System.Drawing.Point(horizontalScrollBar.LargeChange + this.scrollOffset + xpos, 0);
+                bookmarkPanel.Location = location;
+            }
+            else
+            {
+                // Left-to-right: scrolling by 20 shifts the panel 20 pixels left.
+                var location = new System.Drawing.Point(-this.scrollOffset, 0);
+                bookmarkPanel.Location = location;
+            }
+            bookmarkPanel.x();
+        }
+        catch (Exception ex)
+        {
+            // The viewer is read into a local before the null check; if it is null the exception
+            // is swallowed.
+            Evviria.PDF.Viewer.PdfViewer pdfViewer = viewer;
+            if (pdfViewer != null)
+                pdfViewer.a(ex);
+        }
+    }
+
+    private static int scrollBarSize = 15;
+}

@@ -1,0 +1,277 @@
+using System;
+using System.Drawing;
+using System.Windows.Forms;
+using System.Resources;
+using System.Runtime.InteropServices;
+using System.Runtime.ExceptionServices;
+
+namespace Evviria.PDF.Viewer
+{
+    [System.ComponentModel.DisplayName("PdfNavigation Panel for Evviria PDF Viewer for .NET SDK"),
+       System.ComponentModel.Description("PdfNavigation Panel for PDF Viewer for WinForms(Managed)."),
+       System.ComponentModel.ToolboxItem(true), ToolboxBitmap(typeof(PdfNavigationPanel), "NavigationPanel.bmp")]
+    public partial class PdfNavigationPanel : System.Windows.Forms.UserControl
+    {
+        #region Fields
+
+        #region Events definition
+
+        internal event MouseEventHandler NavigationPanelMouseMoved;
+
+        internal event EventHandler NavigationPanelMouseLeaved;
+
+        #endregion
+
+        bool m_bSDIPDF;
+
+        Evviria.PDF.Viewer.PdfViewer m_PDFReader;
+
+        bool m_bShowNavigationIconsOnExpand = true;
+
+        bool m_bShowShrinkIcon = true;
+
+        NavigationPane m_ePane = NavigationPane.Bookmark;
+
+        #region Expand panel fields
+
+        /// <summary>
+        /// The width of this control window.
+        /// Note:the value of this field will be changed when expanding operation has finished.
+        /// </summary>
+        private int m_ExpandWindowWidth;
+
+        private System.Resources.ResourceManager rm;
+
+        internal ViewOptions m_bookmarkControl;
+
+        internal ThumbnailPanel m_pageThumbnailControl;
+
+        bool m_bPanelVisible;
+
+        bool m_needRedrawWhenExpand = false;
+
+        #endregion
+
+        #endregion
+
+        #region Constructor and Destructor
+
+        public PdfNavigationPanel()
+            : base()
+        {
+            // Set only after Init returns, so an exception from Init leaves this false and the
+            // finally block disposes the half-built control before the exception propagates.
+            bool bLoadedAtRunTime = false;
+            //Initialize all configurations to initial state.
+            try
+            {
+                Init();
+
+                bLoadedAtRunTime = true;
+            }
+            finally
+            {
+                // Disposes only on the failure path; a normal construction skips this.
+                if (!bLoadedAtRunTime)
+                    base.Dispose(true);
+            }
+        }
+        #endregion
+
+        #region Public properties.
+
+        [System.ComponentModel.Browsable(true),
+            System.ComponentModel.Description("Gets or sets the Navigation Icons on expand."),
+            System.ComponentModel.DefaultValue(true)]
+        public bool ShowNavigationIconsOnExpand
+        {
+            get { return m_bShowNavigationIconsOnExpand; }
+            set
+            {
+                m_bShowNavigationIconsOnExpand = value;
+
+                // Redraws on every assignment, even when the value does not change.
+                RedrawNavigationIcons();
+            }
+        }
+
+        [System.ComponentModel.Browsable(true),
+            System.ComponentModel.Description("Gets or sets the ShrinkIcon."),
+            System.ComponentModel.DefaultValue(true)]
+        public bool ShowShrinkIcon
+        {
+            get { return m_bShowShrinkIcon; }
+        }
+
+        [System.ComponentModel.Browsable(false),
+            System.ComponentModel.Description("Gets or sets the VisibleNavigationPane.")]
+        public NavigationPane VisibleNavigationPane
+        {
+            get { return m_ePane; }
+        }
+        #endregion
+
+        #region Internal properties.
+
+        internal bool PanelVisible
+        {
+            get { return m_bPanelVisible; }
+            set
+            {
+                m_bPanelVisible = value;
+                // Keeps the field and Visible in step; setting Visible directly would leave
+                // m_bPanelVisible stale.
+                this.Visible = value;
+            }
+        }
+
+        internal int ExpandWindowWidth
+        {
+            get { return m_ExpandWindowWidth; }
+            set { m_ExpandWindowWidth = value; }
+        }
+
+        internal ViewOptions BookmarkControl
+        {
+            get { return m_bookmarkControl; }
+        }
+
+        internal ThumbnailPanel ThumbnailControl
+        {
+            get { return m_pageThumbnailControl; }
+        }
+        #endregion
+
+        #region Internal functions
+        internal void OnNavigationResized(object sender, EventArgs e)
+        {
+            this.RefreshNavigationPanel();
+        }
+
+        internal void ForwardPaneEvent(object sender, EventArgs e)
+        {
+            // Sender and arguments are passed through unchanged, so the close sees the original
+            // source of the event.
+            this.CloseNavigationPanel(sender, e);
+        }
+        #endregion
+
+        #region Private functions
+        //Mehods
+        private void Initliaze_InstantPane(bool bNeedLargerWidth, NavigationPane ePane, bool bNeedShowPanel, bool bExpand)
+        {
+            // m_ePane is set before the pane is built, so the builder already sees the new pane.
+            // Any value other than Bookmark or PageThumbnail becomes None and hides the panel.
+            switch (ePane)
+            {
+                case NavigationPane.Bookmark:
+                    {
+                        m_ePane = NavigationPane.Bookmark;
+                        InitliazeBookmarkPanel(bNeedLargerWidth, bNeedShowPanel, bExpand);
+                        break;
+                    }
+                case NavigationPane.PageThumbnail:
+                    {
+                        m_ePane = NavigationPane.PageThumbnail;
+                        CreateThumbnailPanel(bNeedLargerWidth, bNeedShowPanel, bExpand);
+                        break;
+                    }
+                default:
+                    {
+                        m_ePane = NavigationPane.None;
+                        HideNavigationPanel(bNeedLargerWidth, bNeedShowPanel, bExpand);
+                        break;
+                    }
+            }
+        }
+
+        private void PdfNavigationPanel_Load(object sender, EventArgs e)
+        {
+            this.BackColor = System.Drawing.Color.Gray;
+        }
+
+        /// <summary> 
+        /// Clean up any resources being used.
+        /// </summary>
+        [HandleProcessCorruptedStateExceptions()]
+        protected override void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
+        {
+            try
+            {
+                if (disposing)
+                {
+                    CleanCode();
+                }
+            }
+            finally
+            {
+                // In finally so the base control releases its handle even when CleanCode throws.
+                base.Dispose(disposing);
+            }
+        }
+
+        #region Control Events.
+
+        private void pictureBox_MouseLeave(object sender, EventArgs e)
+        {
+            try
+            {
+                // Exceptions from subscribers are handed to the viewer instead of leaving the
+                // Windows message loop; with no viewer set they are dropped.
+                if (NavigationPanelMouseLeaved != null)
+                    NavigationPanelMouseLeaved(this, e);
+            }
+            catch (Exception ex)
+            {
+                if (m_PDFReader != null)
+                    m_PDFReader.SetOwnerExceptionMsg(ex);
+            }
+        }
+
+        private void pictureBox_MouseMove(object sender, MouseEventArgs e)
+        {
+            try
+            {
+                // Same routing as mouse leave: a failing subscriber is reported through the
+                // viewer, or dropped when there is none.
+                if (NavigationPanelMouseMoved != null)
+                    NavigationPanelMouseMoved(this, e);
+            }
+            catch (Exception ex)
+            {
+                if (m_PDFReader != null)
+                    m_PDFReader.SetOwnerExceptionMsg(ex);
+            }
+        }
+        #endregion
+        #endregion
+
+        #region Design Panel Begin
+        //Overrides CreateParams in order to prevent the Background from flashing when expanding the navigation.
+        protected override CreateParams CreateParams
+        {
+            get
+            {
+                // WS_EX_COMPOSITED (http://msdn.microsoft.com/en-US/library/ms632680(VS.85).aspx) 
+                CreateParams cp = base.CreateParams;
+                // OR-ing keeps every extended style the base class already set and only adds the
+                // composited flag; it is applied each time the window handle is created.
+                cp.ExStyle |= 0x02000000;
+                return cp;
+            }
+        }
+        #endregion
+
+        #region Panel functions begin
+
+        #region Events handlers.
+
+        private void PdfNavigationPanel_RightToLeftChanged(object sender, EventArgs e)
+        {
+            // Mirroring changes the layout of the hosted panes, so they are drawn again.
+            ReDrawPanels();
+        }
+        #endregion
+        #endregion
+    }
+}
