@@ -8,6 +8,13 @@ internal abstract class PaletteBuilder
 
 	internal abstract void Clear();
 
+	/// <summary>
+	/// Counts a pixel of the page; only builders that build from the page use it.
+	/// </summary>
+	internal virtual void AddColor(byte r, byte g, byte b)
+	{
+	}
+
 	virtual internal Rgb[] _Deleted
 	{
 		// Returns the colors array itself, not a copy, so changes are shared.

@@ -1,3 +1,5 @@
+using System.Drawing;
+
 internal struct Rgb
 {
 	byte r;
@@ -17,5 +19,18 @@ internal struct Rgb
 	{
 		get { return r; }
 		set { r = value; }
+	}
+
+	/// <summary>
+	/// Squared distance to a colour.
+	/// </summary>
+	internal int DistanceTo(byte r, byte g, byte b)
+	{
+		return (this.r - r) * (this.r - r) + (this.g - g) * (this.g - g) + (this.b - b) * (this.b - b);
+	}
+
+	internal Color ToColor()
+	{
+		return Color.FromArgb(r, g, b);
 	}
 }

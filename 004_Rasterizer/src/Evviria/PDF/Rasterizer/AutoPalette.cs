@@ -49,5 +49,10 @@ namespace Evviria.PDF.Rasterizer
 		{
 			get { return PdfRasterizerAssignment.Assigned; }
 		}
+
+		internal override PaletteBuilder CreateBuilder()
+		{
+			return new MedianCutPaletteBuilder(m_nMaxPaletteSize);
+		}
 	}
 }

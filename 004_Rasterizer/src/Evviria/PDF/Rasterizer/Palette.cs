@@ -18,6 +18,11 @@ namespace Evviria.PDF.Rasterizer
 		internal abstract PdfRasterizerAssignment _Deleted { get; }
 
 		/// <summary>
+		/// Creates the builder that maps the page's colours to this palette.
+		/// </summary>
+		internal abstract PaletteBuilder CreateBuilder();
+
+		/// <summary>
 		/// This creates a <see cref="WebPalette">WebPalette</see> object.
 		/// </summary>
 		/// <returns> A pointer to this object.</returns>

@@ -1,0 +1,8 @@
+<%@ Page Inherits="GifImage_Example.GifWithWebPaletteExample" %>
+<html>
+<body>
+    <form id="form1" runat="server">
+        <asp:Image ID="RasterizerOutput" runat="server" />
+    </form>
+</body>
+</html>
