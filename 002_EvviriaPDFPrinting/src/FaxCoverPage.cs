@@ -39,7 +39,7 @@ namespace Evviria.PDF.Printing
             // allocated and is left alone. Otherwise the buffer is freed and the field cleared.
             // Each field is cleared right after its own free, so if a later free throws, no
             // earlier field keeps a dangling pointer.
-            int recipientName = faxCoverPageInfo->recipientName;
+            long recipientName = faxCoverPageInfo->recipientName;
             if (recipientName != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(recipientName));
@@ -48,84 +48,84 @@ namespace Evviria.PDF.Printing
 
             // The recipient fax number is optional in this structure. Only the options structure
             // frees its recipient number without a check.
-            int recipientFaxNumber = faxCoverPageInfo->recipientFaxNumber;
+            long recipientFaxNumber = faxCoverPageInfo->recipientFaxNumber;
             if (recipientFaxNumber != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(recipientFaxNumber));
                 faxCoverPageInfo->recipientFaxNumber = 0;
             }
 
-            int recipientCompany = faxCoverPageInfo->recipientCompany;
+            long recipientCompany = faxCoverPageInfo->recipientCompany;
             if (recipientCompany != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(recipientCompany));
                 faxCoverPageInfo->recipientCompany = 0;
             }
 
-            int recipientStreetAddress = faxCoverPageInfo->recipientStreetAddress;
+            long recipientStreetAddress = faxCoverPageInfo->recipientStreetAddress;
             if (recipientStreetAddress != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(recipientStreetAddress));
                 faxCoverPageInfo->recipientStreetAddress = 0;
             }
 
-            int recipientCity = faxCoverPageInfo->recipientCity;
+            long recipientCity = faxCoverPageInfo->recipientCity;
             if (recipientCity != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(recipientCity));
                 faxCoverPageInfo->recipientCity = 0;
             }
 
-            int recipientState = faxCoverPageInfo->recipientState;
+            long recipientState = faxCoverPageInfo->recipientState;
             if (recipientState != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(recipientState));
                 faxCoverPageInfo->recipientState = 0;
             }
 
-            int recipientZip = faxCoverPageInfo->recipientZip;
+            long recipientZip = faxCoverPageInfo->recipientZip;
             if (recipientZip != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(recipientZip));
                 faxCoverPageInfo->recipientZip = 0;
             }
 
-            int recipientCountry = faxCoverPageInfo->recipientCountry;
+            long recipientCountry = faxCoverPageInfo->recipientCountry;
             if (recipientCountry != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(recipientCountry));
                 faxCoverPageInfo->recipientCountry = 0;
             }
 
-            int recipientTitle = faxCoverPageInfo->recipientTitle;
+            long recipientTitle = faxCoverPageInfo->recipientTitle;
             if (recipientTitle != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(recipientTitle));
                 faxCoverPageInfo->recipientTitle = 0;
             }
 
-            int recipientDepartment = faxCoverPageInfo->recipientDepartment;
+            long recipientDepartment = faxCoverPageInfo->recipientDepartment;
             if (recipientDepartment != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(recipientDepartment));
                 faxCoverPageInfo->recipientDepartment = 0;
             }
 
-            int recipientOfficeLocation = faxCoverPageInfo->recipientOfficeLocation;
+            long recipientOfficeLocation = faxCoverPageInfo->recipientOfficeLocation;
             if (recipientOfficeLocation != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(recipientOfficeLocation));
                 faxCoverPageInfo->recipientOfficeLocation = 0;
             }
 
-            int recipientHomePhone = faxCoverPageInfo->recipientHomePhone;
+            long recipientHomePhone = faxCoverPageInfo->recipientHomePhone;
             if (recipientHomePhone != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(recipientHomePhone));
                 faxCoverPageInfo->recipientHomePhone = 0;
             }
 
-            int recipientOfficePhone = faxCoverPageInfo->recipientOfficePhone;
+            long recipientOfficePhone = faxCoverPageInfo->recipientOfficePhone;
             if (recipientOfficePhone != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(recipientOfficePhone));
@@ -135,63 +135,63 @@ namespace Evviria.PDF.Printing
             // The sender fields use the same check, free and clear sequence as the recipient
             // fields above. A field added to the structure needs its own block in this method, or
             // its buffer is never released here.
-            int senderName = faxCoverPageInfo->senderName;
+            long senderName = faxCoverPageInfo->senderName;
             if (senderName != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(senderName));
                 faxCoverPageInfo->senderName = 0;
             }
 
-            int senderFaxNumber = faxCoverPageInfo->senderFaxNumber;
+            long senderFaxNumber = faxCoverPageInfo->senderFaxNumber;
             if (senderFaxNumber != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(senderFaxNumber));
                 faxCoverPageInfo->senderFaxNumber = 0;
             }
 
-            int senderCompany = faxCoverPageInfo->senderCompany;
+            long senderCompany = faxCoverPageInfo->senderCompany;
             if (senderCompany != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(senderCompany));
                 faxCoverPageInfo->senderCompany = 0;
             }
 
-            int senderAddress = faxCoverPageInfo->senderAddress;
+            long senderAddress = faxCoverPageInfo->senderAddress;
             if (senderAddress != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(senderAddress));
                 faxCoverPageInfo->senderAddress = 0;
             }
 
-            int senderTitle = faxCoverPageInfo->senderTitle;
+            long senderTitle = faxCoverPageInfo->senderTitle;
             if (senderTitle != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(senderTitle));
                 faxCoverPageInfo->senderTitle = 0;
             }
 
-            int senderDepartment = faxCoverPageInfo->senderDepartment;
+            long senderDepartment = faxCoverPageInfo->senderDepartment;
             if (senderDepartment != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(senderDepartment));
                 faxCoverPageInfo->senderDepartment = 0;
             }
 
-            int senderOfficeLocation = faxCoverPageInfo->senderOfficeLocation;
+            long senderOfficeLocation = faxCoverPageInfo->senderOfficeLocation;
             if (senderOfficeLocation != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(senderOfficeLocation));
                 faxCoverPageInfo->senderOfficeLocation = 0;
             }
 
-            int senderHomePhone = faxCoverPageInfo->senderHomePhone;
+            long senderHomePhone = faxCoverPageInfo->senderHomePhone;
             if (senderHomePhone != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(senderHomePhone));
                 faxCoverPageInfo->senderHomePhone = 0;
             }
 
-            int senderOfficePhone = faxCoverPageInfo->senderOfficePhone;
+            long senderOfficePhone = faxCoverPageInfo->senderOfficePhone;
             if (senderOfficePhone != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(senderOfficePhone));
@@ -200,14 +200,14 @@ namespace Evviria.PDF.Printing
 
             // Note and subject are the last fields. After this block, every pointer field this
             // method handles is zero.
-            int note = faxCoverPageInfo->note;
+            long note = faxCoverPageInfo->note;
             if (note != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(note));
                 faxCoverPageInfo->note = 0;
             }
 
-            int subject = faxCoverPageInfo->subject;
+            long subject = faxCoverPageInfo->subject;
             if (subject != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(subject));
@@ -440,6 +440,38 @@ namespace Evviria.PDF.Printing
         /// it without checking.
         /// </summary>
         internal abstract unsafe void SetCoverPageName(_FaxCoverPageInfo* faxCoverPageInfo);
+
+        /// <summary>
+        /// Fills the structure's fields, all but the page name, with HGlobal copies of the
+        /// properties (zero for a null one); SetFaxCoverPageInfo frees them.
+        /// </summary>
+        internal unsafe void GetFaxCoverPageInfo(_FaxCoverPageInfo* faxCoverPageInfo)
+        {
+            faxCoverPageInfo->recipientName = (long)Marshal.StringToHGlobalUni(RecipientName);
+            faxCoverPageInfo->recipientFaxNumber = (long)Marshal.StringToHGlobalUni(RecipientFaxNumber);
+            faxCoverPageInfo->recipientCompany = (long)Marshal.StringToHGlobalUni(RecipientCompany);
+            faxCoverPageInfo->recipientStreetAddress = (long)Marshal.StringToHGlobalUni(RecipientStreetAddress);
+            faxCoverPageInfo->recipientCity = (long)Marshal.StringToHGlobalUni(RecipientCity);
+            faxCoverPageInfo->recipientState = (long)Marshal.StringToHGlobalUni(RecipientState);
+            faxCoverPageInfo->recipientZip = (long)Marshal.StringToHGlobalUni(RecipientZip);
+            faxCoverPageInfo->recipientCountry = (long)Marshal.StringToHGlobalUni(RecipientCountry);
+            faxCoverPageInfo->recipientTitle = (long)Marshal.StringToHGlobalUni(RecipientTitle);
+            faxCoverPageInfo->recipientDepartment = (long)Marshal.StringToHGlobalUni(RecipientDepartment);
+            faxCoverPageInfo->recipientOfficeLocation = (long)Marshal.StringToHGlobalUni(RecipientOfficeLocation);
+            faxCoverPageInfo->recipientHomePhone = (long)Marshal.StringToHGlobalUni(RecipientHomePhone);
+            faxCoverPageInfo->recipientOfficePhone = (long)Marshal.StringToHGlobalUni(RecipientOfficePhone);
+            faxCoverPageInfo->senderName = (long)Marshal.StringToHGlobalUni(SenderName);
+            faxCoverPageInfo->senderFaxNumber = (long)Marshal.StringToHGlobalUni(SenderFaxNumber);
+            faxCoverPageInfo->senderCompany = (long)Marshal.StringToHGlobalUni(SenderCompany);
+            faxCoverPageInfo->senderAddress = (long)Marshal.StringToHGlobalUni(SenderAddress);
+            faxCoverPageInfo->senderTitle = (long)Marshal.StringToHGlobalUni(SenderTitle);
+            faxCoverPageInfo->senderDepartment = (long)Marshal.StringToHGlobalUni(SenderDepartment);
+            faxCoverPageInfo->senderOfficeLocation = (long)Marshal.StringToHGlobalUni(SenderOfficeLocation);
+            faxCoverPageInfo->senderHomePhone = (long)Marshal.StringToHGlobalUni(SenderHomePhone);
+            faxCoverPageInfo->senderOfficePhone = (long)Marshal.StringToHGlobalUni(SenderOfficePhone);
+            faxCoverPageInfo->note = (long)Marshal.StringToHGlobalUni(Note);
+            faxCoverPageInfo->subject = (long)Marshal.StringToHGlobalUni(Subject);
+        }
 
     }
 }

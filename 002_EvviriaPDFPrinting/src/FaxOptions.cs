@@ -163,11 +163,25 @@ namespace Evviria.PDF.Printing
         /// Frees the native string buffers in the options structure and zeros each field, so a
         /// second call releases nothing twice. It reads none of this object's fields.
         /// </summary>
+        /// <summary>
+        /// Fills the structure with HGlobal copies of the options (zero for a null one);
+        /// SetFaxOptions frees them. Nothing gives a TSID, so it stays zero.
+        /// </summary>
+        internal unsafe void GetFaxOptions(_FaxOptions* faxOptions)
+        {
+            faxOptions->recipientName = (long)Marshal.StringToHGlobalUni(_recipientName);
+            faxOptions->recipientNumber = (long)Marshal.StringToHGlobalUni(_recipientNumber);
+            faxOptions->senderName = (long)Marshal.StringToHGlobalUni(_senderName);
+            faxOptions->senderCompany = (long)Marshal.StringToHGlobalUni(_senderCompany);
+            faxOptions->senderDept = (long)Marshal.StringToHGlobalUni(_senderDept);
+            faxOptions->senderBillingCode = (long)Marshal.StringToHGlobalUni(_senderBillingCode);
+        }
+
         internal unsafe void SetFaxOptions(_FaxOptions* faxOptions)
         {
 
             // Optional fields are freed only when non-zero, and are cleared afterwards.
-            int recipientName = faxOptions->recipientName;
+            long recipientName = faxOptions->recipientName;
             if (recipientName != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(recipientName));
@@ -182,28 +196,28 @@ namespace Evviria.PDF.Printing
             Marshal.FreeHGlobal(new IntPtr(faxOptions->tsid));
             faxOptions->tsid = 0;
 
-            int senderName = faxOptions->senderName;
+            long senderName = faxOptions->senderName;
             if (senderName != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(senderName));
                 faxOptions->senderName = 0;
             }
 
-            int senderCompany = faxOptions->senderCompany;
+            long senderCompany = faxOptions->senderCompany;
             if (senderCompany != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(senderCompany));
                 faxOptions->senderCompany = 0;
             }
 
-            int senderDept = faxOptions->senderDept;
+            long senderDept = faxOptions->senderDept;
             if (senderDept != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(senderDept));
                 faxOptions->senderDept = 0;
             }
 
-            int senderBillingCode = faxOptions->senderBillingCode;
+            long senderBillingCode = faxOptions->senderBillingCode;
             if (senderBillingCode != 0)
             {
                 Marshal.FreeHGlobal(new IntPtr(senderBillingCode));

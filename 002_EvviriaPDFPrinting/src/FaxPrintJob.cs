@@ -310,6 +310,50 @@ namespace Evviria.PDF.Printing
         }
 
         /// <summary>
+        /// Starts the fax with the fax service instead of the printer: keeps the fax context, takes
+        /// its device context, and returns the fax id, which JobId holds while the fax is submitted.
+        /// </summary>
+        internal override unsafe int StartDocument()
+        {
+            _FaxOptions faxOptions = new _FaxOptions();
+            try
+            {
+                _faxOptions.GetFaxOptions(&faxOptions);
+                int faxId;
+                IntPtr hdc;
+                _faxContext = NativeMethods.FaxStartPrintJob(Printer.Name, DocumentName, &faxOptions, out faxId, out hdc);
+                PrinterHdc = hdc;
+                return faxId;
+            }
+            finally
+            {
+                _faxOptions.SetFaxOptions(&faxOptions);
+            }
+        }
+
+        /// <summary>
+        /// Hands the cover page of the fax options, if any, to the fax service.
+        /// </summary>
+        internal override unsafe void CheckAddCoverPage()
+        {
+            FaxCoverPage coverPage = _faxOptions.CoverPage;
+            if (coverPage != null)
+            {
+                _FaxCoverPageInfo coverPageInfo = new _FaxCoverPageInfo();
+                try
+                {
+                    coverPage.SetCoverPageName(&coverPageInfo);
+                    coverPage.GetFaxCoverPageInfo(&coverPageInfo);
+                    NativeMethods.FaxPrintCoverPage(_faxContext, &coverPageInfo);
+                }
+                finally
+                {
+                    coverPage.SetFaxCoverPageInfo(&coverPageInfo);
+                }
+            }
+        }
+
+        /// <summary>
         /// Frees the fax context and zeros the field; used on the disposing path.
         /// </summary>
         private unsafe void Dispose_internal()

@@ -45,6 +45,28 @@ namespace Evviria.PDF.Printing
         }
 
 
+        /// <summary>
+        /// Gets the name of the printer.
+        /// </summary>
+        public string Name
+        {
+            get
+            {
+                return _sharedPrinter.Name;
+            }
+        }
+
+        /// <summary>
+        /// Gets a value telling whether the printer is a fax device.
+        /// </summary>
+        public bool Fax
+        {
+            get
+            {
+                return _sharedPrinter.Fax;
+            }
+        }
+
         internal Win32Printer SharedPrinter
         {
             get

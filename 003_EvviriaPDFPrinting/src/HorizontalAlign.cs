@@ -1,0 +1,12 @@
+namespace Evviria.PDF.Printing
+{
+    /// <summary>
+    /// Horizontal placement of a page on the paper.
+    /// </summary>
+    public enum HorizontalAlign
+    {
+        Left,
+        Center,
+        Right
+    }
+}
