@@ -20,7 +20,7 @@ for dll in $(find Tests -path '*/bin/Release/*.Tests.dll' | sort); do
   echo "== $dll"
   out=$(mono "$runner" "$dll" -noshadow -parallel none 2>&1)
   echo "$out"
-  line=$(echo "$out" | grep -E '^ *Total: ' | tail -n 1)
+  line=$(echo "$out" | grep -E 'Total: [0-9]+, Errors: ' | tail -n 1)
   if [ -z "$line" ]; then
     failed=$((failed + 1))
     continue

@@ -248,4 +248,157 @@ internal partial class BookmarkNode: UserControl
             base.Dispose(false);
     }
 
+    private bool expanded;
+
+    /// <summary>
+    /// A row of the bookmark tree: the expand arrow (shown when the bookmark has children), an
+    /// icon and the title, indented 16 pixels per level. Children start collapsed.
+    /// </summary>
+    internal BookmarkNode(@as panel, Evviria.PDF.Viewer.Bookmark bookmark, BookmarkNode parent, int level)
+    {
+        this.bookmarkPanel = panel;
+        this.bookmark = bookmark;
+        this.parentNode = parent;
+        this.level = level;
+        components = new Container();
+        highlightColor = Color.FromArgb(204, 224, 255);
+        collapsedImage = Arrow(false, Color.Gray);
+        collapsedHotImage = Arrow(false, Color.Black);
+        expandedImage = Arrow(true, Color.Gray);
+        expandedHotImage = Arrow(true, Color.Black);
+        expandPictureBox = new PictureBox();
+        expandPictureBox.Size = new Size(16, 16);
+        expandPictureBox.Image = collapsedImage;
+        expandPictureBox.Visible = bookmark.Children.Count > 0;
+        iconPictureBox = new PictureBox();
+        iconPictureBox.Size = new Size(16, 16);
+        titleLabel = new Label();
+        titleLabel.AutoSize = true;
+        titleLabel.BackColor = Color.White;
+        Title = bookmark.Title;
+        toolTip = new ToolTip(components);
+        toolTip.SetToolTip(titleLabel, bookmark.Title);
+        this.BackColor = Color.White;
+        this.Controls.AddRange(new Control[] { expandPictureBox, iconPictureBox, titleLabel });
+        expandPictureBox.Click += new EventHandler(this.e);
+        expandPictureBox.MouseDown += new MouseEventHandler(this.c);
+        titleLabel.MouseEnter += new EventHandler(this.d);
+        titleLabel.MouseLeave += new EventHandler(this.c);
+        titleLabel.Click += new EventHandler(this.b);
+        titleLabel.MouseDown += new MouseEventHandler(this.d);
+        iconPictureBox.MouseDown += new MouseEventHandler(this.b);
+        this.Paint += new PaintEventHandler(this.HandlePaint);
+        this.MouseDown += new MouseEventHandler(this.a);
+        this.KeyDown += new KeyEventHandler(this.HandleKeyDown);
+        this.RightToLeftChanged += new EventHandler(this.FlipArrowImages);
+    }
+
+    internal bool Expanded
+    {
+        get
+        {
+            return expanded;
+        }
+        set
+        {
+            expanded = value;
+            expandPictureBox.Image = value ? expandedImage : collapsedImage;
+        }
+    }
+
+    /// <summary>
+    /// True when every ancestor is expanded.
+    /// </summary>
+    internal bool Shown
+    {
+        get
+        {
+            return parentNode == null || parentNode.expanded && parentNode.Shown;
+        }
+    }
+
+    internal void HighlightTitle()
+    {
+        titleLabel.BackColor = highlightColor;
+        this.Invalidate();
+    }
+
+    /// <summary>
+    /// Sizes the row to its content and places its parts, mirrored when right to left.
+    /// </summary>
+    internal void ArrangeRow()
+    {
+        int height = Math.Max(16, titleLabel.PreferredHeight) + 4;
+        int x = level * 16;
+        this.Size = new Size(x + 38 + titleLabel.PreferredWidth, height);
+        bool mirror = RightToLeft == RightToLeft.Yes;
+        foreach (Control part in new Control[] { expandPictureBox, iconPictureBox, titleLabel })
+        {
+            part.Location = new Point(mirror ? this.Width - x - part.Width : x, (height - part.Height) / 2);
+            x += part == titleLabel ? 0 : 18;
+        }
+    }
+
+    private static Image Arrow(bool down, Color color)
+    {
+        Bitmap image = new Bitmap(16, 16);
+        using (Graphics g = Graphics.FromImage(image))
+        using (Brush brush = new SolidBrush(color))
+            g.FillPolygon(brush, down ? new Point[] { new Point(4, 6), new Point(12, 6), new Point(8, 11) } : new Point[] { new Point(6, 4), new Point(11, 8), new Point(6, 12) });
+        return image;
+    }
+
+    // Mouse down on the node or its parts selects it; the right button opens the panel's menu.
+    private void a(object sender, MouseEventArgs e)
+    {
+        d(sender, e);
+    }
+
+    private void b(object sender, MouseEventArgs e)
+    {
+        d(sender, e);
+    }
+
+    private void c(object sender, MouseEventArgs e)
+    {
+        d(sender, e);
+    }
+
+    private void d(object sender, MouseEventArgs e)
+    {
+        bookmarkPanel.SelectNode(this);
+        if (e.Button == MouseButtons.Right && bookmarkPanel.ContextMenu != null)
+            bookmarkPanel.ContextMenu.Show((Control)sender, e.Location);
+    }
+
+    // A click on the title goes to the bookmark's page.
+    private void b(object sender, EventArgs e)
+    {
+        OnBookmarkAction(this, new ao(bookmark));
+    }
+
+    // The pointer over the title shows the arrow hot.
+    private void d(object sender, EventArgs e)
+    {
+        expandPictureBox.Image = expanded ? expandedHotImage : collapsedHotImage;
+    }
+
+    private void c(object sender, EventArgs e)
+    {
+        Expanded = expanded;
+    }
+
+    private void e(object sender, EventArgs e)
+    {
+        bookmarkPanel.Expand(this, !expanded);
+    }
+
+    /// <summary>
+    /// The selected node gets a focus rectangle around its title.
+    /// </summary>
+    private void a(Graphics graphics)
+    {
+        if (bookmarkPanel.SelectedNode == this)
+            ControlPaint.DrawFocusRectangle(graphics, Rectangle.Inflate(titleLabel.Bounds, 1, 1));
+    }
 }

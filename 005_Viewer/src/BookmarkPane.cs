@@ -119,4 +119,52 @@ internal partial class BookmarkPane: System.Windows.Forms.UserControl
     }
 
     private static int scrollBarSize = 15;
+
+    /// <summary>
+    /// Builds the bookmark panel and its scroll bars; the vertical bar always shows (at the left
+    /// when right to left), as the right-to-left position in HandleHorizontalScroll counts on it.
+    /// </summary>
+    private void a()
+    {
+        this.BackColor = System.Drawing.Color.White;
+        bookmarkPanel = new @as(this, viewer);
+        horizontalScrollBar = new System.Windows.Forms.HScrollBar();
+        verticalScrollBar = new System.Windows.Forms.VScrollBar();
+        verticalScrollBar.SmallChange = 16;
+        horizontalScrollBar.SmallChange = 16;
+        horizontalScrollBar.Scroll += new System.Windows.Forms.ScrollEventHandler(this.HandleHorizontalScroll);
+        verticalScrollBar.ValueChanged += delegate { bookmarkPanel.x(); };
+        this.Controls.Add(verticalScrollBar);
+        this.Controls.Add(horizontalScrollBar);
+        this.Controls.Add(bookmarkPanel);
+        this.Resize += new EventHandler(this.HandleLayoutChanged);
+        this.RightToLeftChanged += new EventHandler(this.HandleLayoutChanged);
+    }
+
+    /// <summary>
+    /// Fits the scroll bars to the nodes' extent and places the panel for the current offsets.
+    /// </summary>
+    private void a(object sender, System.EventArgs e)
+    {
+        bookmarkPanel.x();
+        System.Drawing.Size content = bookmarkPanel.ContentSize;
+        bool rightToLeft = RightToLeft == System.Windows.Forms.RightToLeft.Yes;
+        int width = Math.Max(Width - ScrollBarSize, 1);
+        bool horizontal = content.Width > width;
+        int height = Math.Max(Height - (horizontal ? ScrollBarSize : 0), 1);
+        verticalScrollBar.SetBounds(rightToLeft ? 0 : width, 0, ScrollBarSize, height);
+        verticalScrollBar.Enabled = content.Height > height;
+        verticalScrollBar.Maximum = Math.Max(content.Height, height) - 1;
+        verticalScrollBar.LargeChange = height;
+        verticalScrollBar.Value = Math.Min(verticalScrollBar.Value, Math.Max(content.Height - height, 0));
+        horizontalScrollBar.Visible = horizontal;
+        horizontalScrollBar.SetBounds(rightToLeft ? ScrollBarSize : 0, height, width, ScrollBarSize);
+        // The range covers the whole panel, so LargeChange stays the visible width that the
+        // right-to-left position in HandleHorizontalScroll counts on.
+        horizontalScrollBar.Maximum = Math.Max(content.Width, width) - 1;
+        horizontalScrollBar.LargeChange = width;
+        horizontalScrollBar.Value = Math.Min(horizontalScrollBar.Value, Math.Max(content.Width - width, 0));
+        bookmarkPanel.Size = new System.Drawing.Size(Math.Max(content.Width, width), height);
+        HandleHorizontalScroll(this, new System.Windows.Forms.ScrollEventArgs(System.Windows.Forms.ScrollEventType.EndScroll, horizontalScrollBar.Value));
+    }
 }

@@ -273,5 +273,171 @@ namespace Evviria.PDF.Viewer
         }
         #endregion
         #endregion
+
+        #region Panes
+
+        bool m_bExpanded;
+
+        /// <summary>
+        /// Joins the panel to a viewer (null detaches it): the panel then shows the pane chosen
+        /// for the viewer's open document and follows it as documents open and close.
+        /// </summary>
+        public void AssociateToPdfViewer(PdfViewer pdfViewer)
+        {
+            if (m_PDFReader == pdfViewer)
+                return;
+            CleanCode();
+            if (pdfViewer == null)
+                return;
+            m_PDFReader = pdfViewer;
+            m_pageThumbnailControl = new ThumbnailPanel(pdfViewer, m_bookmarkControl, this);
+            m_pageThumbnailControl.Dock = DockStyle.Fill;
+            m_pageThumbnailControl.RestoreRequested += new ThumbnailPanel.RestoreRequestedHandler(this.PageThumbnailControl_RestoreRequested);
+            this.Controls.Add(m_pageThumbnailControl);
+            m_pageThumbnailControl.BringToFront();
+            pdfViewer.ToolStripPdfDocumentOpened += this.PDFReader_DocumentOpened;
+            pdfViewer.ToolStripPdfDocumentClosed += this.ForwardPaneEvent;
+            Initliaze_InstantPane(false, m_ePane, true, true);
+        }
+
+        private void Init()
+        {
+            rm = PdfViewer.RetrieveResourceManager();
+            m_ExpandWindowWidth = 240;
+            m_bookmarkControl = new ViewOptions(rm);
+            m_bookmarkControl.BookmarkButton.Click += new EventHandler(this.NavigationIcon_Click);
+            m_bookmarkControl.ThumbnailButton.Click += new EventHandler(this.NavigationIcon_Click);
+            this.Controls.Add(m_bookmarkControl);
+            this.Width = m_ExpandWindowWidth;
+            this.Load += new EventHandler(this.PdfNavigationPanel_Load);
+            this.RightToLeftChanged += new EventHandler(this.PdfNavigationPanel_RightToLeftChanged);
+            this.Resize += new EventHandler(this.OnNavigationResized);
+            ReDrawPanels();
+        }
+
+        /// <summary>
+        /// The icons show on a minimized panel, and on an expanded one if
+        /// ShowNavigationIconsOnExpand.
+        /// </summary>
+        private void RedrawNavigationIcons()
+        {
+            m_bookmarkControl.Visible = m_bShowNavigationIconsOnExpand || !m_bExpanded;
+        }
+
+        /// <summary>
+        /// Keeps the width of the expanded panel for the next expansion.
+        /// </summary>
+        private void RefreshNavigationPanel()
+        {
+            if (m_bExpanded)
+                m_ExpandWindowWidth = this.Width;
+        }
+
+        private void CloseNavigationPanel(object sender, EventArgs e)
+        {
+            if (m_pageThumbnailControl != null)
+                m_pageThumbnailControl.ClearResources();
+        }
+
+        private void InitliazeBookmarkPanel(bool bNeedLargerWidth, bool bNeedShowPanel, bool bExpand)
+        {
+            if (m_pageThumbnailControl == null)
+                return;
+            ExpandPanel(bNeedLargerWidth, bNeedShowPanel, bExpand);
+            m_pageThumbnailControl.CreateBookmark(m_pageThumbnailControl.Size);
+        }
+
+        private void CreateThumbnailPanel(bool bNeedLargerWidth, bool bNeedShowPanel, bool bExpand)
+        {
+            if (m_pageThumbnailControl == null)
+                return;
+            ExpandPanel(bNeedLargerWidth, bNeedShowPanel, bExpand);
+            m_pageThumbnailControl.CreateThumbnail(m_pageThumbnailControl.Size);
+        }
+
+        private void HideNavigationPanel(bool bNeedLargerWidth, bool bNeedShowPanel, bool bExpand)
+        {
+            CloseNavigationPanel(this, EventArgs.Empty);
+            if (m_pageThumbnailControl != null)
+                ExpandPanel(false, bNeedShowPanel, false);
+        }
+
+        /// <summary>
+        /// Expands the panel to its last width (wide enough for a thumbnail if bNeedLargerWidth),
+        /// or minimizes it to its icons.
+        /// </summary>
+        private void ExpandPanel(bool bNeedLargerWidth, bool bNeedShowPanel, bool bExpand)
+        {
+            if (bNeedShowPanel)
+                PanelVisible = true;
+            m_bExpanded = bExpand;
+            m_pageThumbnailControl.Visible = bExpand;
+            RedrawNavigationIcons();
+            if (bExpand)
+            {
+                m_pageThumbnailControl.SetNavButtonVisible(m_bShowShrinkIcon);
+                this.Width = bNeedLargerWidth ? Math.Max(m_ExpandWindowWidth, ThumbnailPanel.ThumbnailSize.Width + m_bookmarkControl.Width + 40) : m_ExpandWindowWidth;
+            }
+            else
+                this.Width = m_bookmarkControl.Width;
+        }
+
+        private void CleanCode()
+        {
+            if (m_PDFReader != null)
+            {
+                m_PDFReader.ToolStripPdfDocumentOpened -= this.PDFReader_DocumentOpened;
+                m_PDFReader.ToolStripPdfDocumentClosed -= this.ForwardPaneEvent;
+                m_PDFReader = null;
+            }
+            if (m_pageThumbnailControl != null)
+            {
+                m_pageThumbnailControl.Dispose();
+                m_pageThumbnailControl = null;
+            }
+        }
+
+        /// <summary>
+        /// The icons go to the right side when right to left.
+        /// </summary>
+        private void ReDrawPanels()
+        {
+            m_bookmarkControl.Dock = this.RightToLeft == RightToLeft.Yes ? DockStyle.Right : DockStyle.Left;
+            RedrawNavigationIcons();
+        }
+
+        private void PDFReader_DocumentOpened(object sender, EventArgs e)
+        {
+            try
+            {
+                if (m_bExpanded)
+                    Initliaze_InstantPane(m_ePane == NavigationPane.PageThumbnail, m_ePane, true, true);
+            }
+            catch (Exception ex)
+            {
+                m_PDFReader.SetOwnerExceptionMsg(ex);
+            }
+        }
+
+        private void NavigationIcon_Click(object sender, EventArgs e)
+        {
+            try
+            {
+                NavigationPane ePane = (NavigationPane)((Control)sender).Tag;
+                Initliaze_InstantPane(ePane == NavigationPane.PageThumbnail, ePane, true, true);
+            }
+            catch (Exception ex)
+            {
+                if (m_PDFReader != null)
+                    m_PDFReader.SetOwnerExceptionMsg(ex);
+            }
+        }
+
+        private void PageThumbnailControl_RestoreRequested(object sender, EventArgs e)
+        {
+            ExpandPanel(false, true, false);
+        }
+
+        #endregion
     }
 }

@@ -373,6 +373,278 @@ namespace Evviria.PDF.Viewer
             }
         }
 
+        /// <summary>
+        /// Runs an action on the associated viewer; an exception goes to its GetMyPdfException.
+        /// </summary>
+        /// <param name="action">The action.</param>
+        private void CallViewer(Action<PdfViewer> action)
+        {
+            PdfViewer pdfViewer = associatedPdfViewer;
+            try
+            {
+                if (null != pdfViewer)
+                {
+                    action(pdfViewer);
+                }
+            }
+            catch (Exception ex)
+            {
+                pdfViewer.GetMyPdfException(ex);
+            }
+        }
+
+        private void FirstPage_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.GoToPage(0));
+        }
+
+        private void PreviousPage_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.GoToPage(v.CurrentPageIndex - 1));
+        }
+
+        private void NextPage_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.GoToPage(v.CurrentPageIndex + 1));
+        }
+
+        private void LastPage_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.GoToPage(v.PageCount - 1));
+        }
+
+        private void ZoomIn_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.ZoomStep(1));
+        }
+
+        private void ZoomOut_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.ZoomStep(-1));
+        }
+
+        private void MarqueeZoom_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.CursorMode = ToolStripCursorType.MarqueeZoom);
+        }
+
+        private void Pan_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.CursorMode = ToolStripCursorType.Pan);
+        }
+
+        private void TextSelection_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.CursorMode = ToolStripCursorType.TextSelection);
+        }
+
+        private void RotateClockwise_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.Rotate(true));
+        }
+
+        private void RotateCounterClockwise_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.Rotate(false));
+        }
+
+        private void SinglePage_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.PageDisplayMode = PageDisplayMode.SinglePage);
+        }
+
+        private void SinglePageContinuous_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.PageDisplayMode = PageDisplayMode.SinglePageContinuous);
+        }
+
+        private void TwoPage_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.PageDisplayMode = PageDisplayMode.TwoUp);
+        }
+
+        private void TwoPageContinuous_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.PageDisplayMode = PageDisplayMode.TwoUpContinuous);
+        }
+
+        private void PreviousView_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.GoToView(-1));
+        }
+
+        private void NextView_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.GoToView(1));
+        }
+
+        private void Print_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.Print());
+        }
+
+        private void Find_Click(object sender, EventArgs e)
+        {
+            CallViewer(v => v.ShowFindDialog());
+        }
+
+        /// <summary>
+        /// Handles the Click event of the zoom levels' menu items: the fit and actual size items,
+        /// and the percent items found by their Text.
+        /// </summary>
+        /// <param name="sender">The source of the event.</param>
+        /// <param name="e">An <see cref="EventArgs"/> that contains the event data.</param>
+        private void ZoomLevelMenuItem_Click(object sender, EventArgs e)
+        {
+            ToolStripItem item = (ToolStripItem)sender;
+            CallViewer(v =>
+            {
+                if (item == actualSizeMenuItem)
+                {
+                    v.SetZoom(Zoom.ActualSize, 1f);
+                }
+                else if (item == fitPageMenuItem || item == fitWidthMenuItem || item == fitHeightMenuItem)
+                {
+                    v.SetZoom(item == fitPageMenuItem ? Zoom.FitPage : item == fitWidthMenuItem ? Zoom.FitWidth : Zoom.FitHeight, v.ZoomFactor);
+                }
+                else
+                {
+                    v.SetZoom(Zoom.ZoomPercent, float.Parse(item.Text.TrimEnd('%')) / 100f);
+                }
+            });
+        }
+
+        /// <summary>
+        /// Goes to the page typed in the page box on Enter; a number out of range puts the
+        /// current page back.
+        /// </summary>
+        private void PageNumberTextBox_KeyDown(object sender, KeyEventArgs e)
+        {
+            if (e.KeyCode == Keys.Enter)
+            {
+                e.SuppressKeyPress = true;
+                int page;
+                CallViewer(v => v.GoToPage(int.TryParse(pageNumberTextBox.Text, out page) && page >= 1 && page <= v.PageCount ? page - 1 : v.CurrentPageIndex));
+            }
+        }
+
+        /// <summary>
+        /// Zooms to the percent typed in the zoom box on Enter; text that is no number puts the
+        /// zoom back.
+        /// </summary>
+        private void ZoomValueTextBox_KeyDown(object sender, KeyEventArgs e)
+        {
+            if (e.KeyCode == Keys.Enter)
+            {
+                e.SuppressKeyPress = true;
+                float percent;
+                bool valid = float.TryParse(zoomValueTextBox.Text.Trim().TrimEnd('%'), out percent) && percent > 0;
+                CallViewer(v =>
+                {
+                    if (valid)
+                    {
+                        v.SetZoom(Zoom.ZoomPercent, percent / 100f);
+                    }
+                    else
+                    {
+                        SetZoomLevelValue();
+                    }
+                });
+            }
+        }
+
+        private void OnPdfDocumentOpened(object sender, EventArgs e)
+        {
+            SetReturnValue(true);
+            totalPagesLabel.Text = "/ " + associatedPdfViewer.PageCount;
+            OnPageChanged(sender, e);
+            OnCursorModeChanged(sender, e);
+            OnPageModeChanged(sender, e);
+            OnZoomValueChanged(sender, e);
+            OnViewChanged(sender, e);
+        }
+
+        private void OnPdfDocumentClosed(object sender, EventArgs e)
+        {
+            SetReturnValue(false);
+            openFileButton.Enabled = true;
+        }
+
+        /// <summary>
+        /// Shows the current page and enables the page buttons that can move.
+        /// </summary>
+        private void OnPageChanged(object sender, EventArgs e)
+        {
+            PdfViewer pdfViewer = associatedPdfViewer;
+            if (null != pdfViewer && pdfViewer.PageCount > 0)
+            {
+                int page = pdfViewer.CurrentPageIndex;
+                pageNumberTextBox.Text = (page + 1).ToString();
+                firstPageButton.Enabled = previousPageButton.Enabled = page > 0;
+                nextPageButton.Enabled = lastPageButton.Enabled = page < pdfViewer.PageCount - 1;
+            }
+        }
+
+        private void OnCursorModeChanged(object sender, EventArgs e)
+        {
+            ToolStripCursorType cursorMode = associatedPdfViewer.CursorMode;
+            SetToolStripButtonChecked(PdfToolStripFunctionality.Pan, cursorMode == ToolStripCursorType.Pan);
+            SetToolStripButtonChecked(PdfToolStripFunctionality.TextSelection, cursorMode == ToolStripCursorType.TextSelection);
+            SetToolStripButtonChecked(PdfToolStripFunctionality.MarqueeZoom, cursorMode == ToolStripCursorType.MarqueeZoom);
+        }
+
+        private void OnPageModeChanged(object sender, EventArgs e)
+        {
+            PageDisplayMode mode = associatedPdfViewer.PageDisplayMode;
+            SetToolStripButtonChecked(PdfToolStripFunctionality.SinglePage, mode == PageDisplayMode.SinglePage);
+            SetToolStripButtonChecked(PdfToolStripFunctionality.SinglePageContinuous, mode == PageDisplayMode.SinglePageContinuous);
+            SetToolStripButtonChecked(PdfToolStripFunctionality.TwoPage, mode == PageDisplayMode.TwoUp);
+            SetToolStripButtonChecked(PdfToolStripFunctionality.TwoPageContinuous, mode == PageDisplayMode.TwoUpContinuous);
+        }
+
+        private void OnZoomValueChanged(object sender, EventArgs e)
+        {
+            SetZoomLevelValue();
+        }
+
+        private void OnViewChanged(object sender, EventArgs e)
+        {
+            previousViewButton.Enabled = associatedPdfViewer.CanGoToPreviousView;
+            nextViewButton.Enabled = associatedPdfViewer.CanGoToNextView;
+        }
+
+        /// <summary>
+        /// Shows the viewer's zoom in the zoom box, rounded by FormatZoomValue.
+        /// </summary>
+        private void SetZoomLevelValue()
+        {
+            zoomValueTextBox.Text = FormatZoomValue(associatedPdfViewer.ZoomFactor) + "%";
+        }
+
+        /// <summary>
+        /// Enables or disables the items that need an open document; disabled, the boxes are
+        /// emptied.
+        /// </summary>
+        /// <param name="value"><c>true</c> to enable.</param>
+        private void SetReturnValue(bool value)
+        {
+            foreach (ToolStripItem item in toolStrip.Items)
+            {
+                item.Enabled = value;
+            }
+            if (!value)
+            {
+                pageNumberTextBox.Text = string.Empty;
+                totalPagesLabel.Text = string.Empty;
+                zoomValueTextBox.Text = string.Empty;
+            }
+        }
+
+        private void SetToolStripButtonChecked(PdfToolStripFunctionality functionality, bool value)
+        {
+            toolStripButtonsMap[functionality].Button.Checked = value;
+        }
+
         #endregion
 
         /// <summary>
@@ -538,20 +810,29 @@ namespace Evviria.PDF.Viewer
             // 
 
             this.zoomValueTextBox.Size = new System.Drawing.Size(50, 35);
+            // Mono lays a ToolStripTextBox out at its text box's preferred width, no width at all.
+            this.zoomValueTextBox.TextBox.MinimumSize = new System.Drawing.Size(50, 0);
             // Items marked Never stay on the visible strip when space runs short. The page and
             // zoom boxes, the open and print buttons and the zoom list never move into the
             // overflow menu.
             this.zoomValueTextBox.Overflow = ToolStripItemOverflow.Never;
             this.zoomValueTextBox.TextBoxTextAlign = HorizontalAlignment.Center;
             this.zoomValueTextBox.Name = PdfToolStripItems.ZoomValueTextBox;
+            this.zoomValueTextBox.KeyDown += ZoomValueTextBox_KeyDown;
+            this.zoomValueTextBox.MouseDown += ZoomValueTextBox_MouseDown;
+            this.zoomValueTextBox.Enter += ZoomValueTextBox_Enter;
 
             // 
             // PageNumberTextBox
             // 
             this.pageNumberTextBox.Size = new System.Drawing.Size(35, 15);
+            this.pageNumberTextBox.TextBox.MinimumSize = new System.Drawing.Size(35, 0);
             this.pageNumberTextBox.Overflow = ToolStripItemOverflow.Never;
             this.pageNumberTextBox.TextBoxTextAlign = HorizontalAlignment.Center;
             this.pageNumberTextBox.Name = PdfToolStripItems.PageNumberTextBox;
+            this.pageNumberTextBox.KeyDown += PageNumberTextBox_KeyDown;
+            this.pageNumberTextBox.MouseDown += PageNumberTextBox_MouseDown;
+            this.pageNumberTextBox.Enter += PageNumberTextBox_Enter;
 
             this.totalPagesLabel.Size = new System.Drawing.Size(35, 40);
             this.totalPagesLabel.Overflow = ToolStripItemOverflow.Never;
@@ -933,6 +1214,10 @@ namespace Evviria.PDF.Viewer
             this.sixteenHundredPercentMenuItem,
             this.thirtyTwoHundredPercentMenuItem,
             this.sixtyFourHundredPercentMenuItem});
+            foreach (ToolStripItem item in this.zoomLevelsDropDown.DropDownItems)
+            {
+                item.Click += ZoomLevelMenuItem_Click;
+            }
             // 
             // zoom
             // 
@@ -1192,6 +1477,7 @@ namespace Evviria.PDF.Viewer
             buttonNode.CursorType = ToolStripCursorType.NoCursor;
             buttonNode.Functionality = pdfToolStripFunctionality;
             buttonNodes.Add(buttonNode);
+            toolStripButton.Click += correspondedMethods[pdfToolStripFunctionality];
             toolStripButtons.Nodes = buttonNodes;
 
             // Dictionary.Add throws on a duplicate key, so registering the same functionality

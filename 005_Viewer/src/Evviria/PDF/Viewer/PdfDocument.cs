@@ -1,0 +1,42 @@
+using System;
+
+namespace Evviria.PDF.Viewer
+{
+    /// <summary>
+    /// The document a PdfViewer has open.
+    /// </summary>
+    public class PdfDocument
+    {
+        private IntPtr handle;
+        private string filePath;
+        private int pageCount;
+
+        /// <summary>
+        /// The path of the open file.
+        /// </summary>
+        public string FilePath
+        {
+            get { return filePath; }
+        }
+
+        public int PageCount
+        {
+            get { return pageCount; }
+        }
+
+        /// <summary>
+        /// The FPDF_DOCUMENT; the viewer closes it.
+        /// </summary>
+        internal IntPtr Handle
+        {
+            get { return handle; }
+        }
+
+        internal PdfDocument(IntPtr handle, string filePath, int pageCount)
+        {
+            this.handle = handle;
+            this.filePath = filePath;
+            this.pageCount = pageCount;
+        }
+    }
+}

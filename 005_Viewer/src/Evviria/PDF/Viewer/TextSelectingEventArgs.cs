@@ -1,0 +1,11 @@
+using System;
+
+namespace Evviria.PDF.Viewer
+{
+    /// <summary>
+    /// Event data of the TextSelecting event.
+    /// </summary>
+    public class TextSelectingEventArgs : EventArgs
+    {
+    }
+}
