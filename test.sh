@@ -1,5 +1,5 @@
 #!/usr/bin/env bash
-# Builds every part and runs every test assembly under Mono; the last line is "N passed, N failed".
+# Builds every part and runs the test assembly of each Tests/<Name>/ project under Mono; the last line is "N passed, N failed".
 set -u
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
@@ -16,7 +16,8 @@ fi
 
 runner=$(ls ~/.nuget/packages/xunit.runner.console/*/tools/net472/xunit.console.exe | tail -n 1)
 passed=0; failed=0
-for dll in $(find Tests -path '*/bin/Release/*.Tests.dll' | sort); do
+for dir in Tests/*/; do
+  dll=$dir/bin/Release/$(basename "$dir").dll
   echo "== $dll"
   out=$(mono "$runner" "$dll" -noshadow -parallel none 2>&1)
   echo "$out"
