@@ -160,10 +160,6 @@ namespace Evviria.PDF.Printing
         }
 
         /// <summary>
-        /// Frees the native string buffers in the options structure and zeros each field, so a
-        /// second call releases nothing twice. It reads none of this object's fields.
-        /// </summary>
-        /// <summary>
         /// Fills the structure with HGlobal copies of the options (zero for a null one);
         /// SetFaxOptions frees them. Nothing gives a TSID, so it stays zero.
         /// </summary>
@@ -177,6 +173,10 @@ namespace Evviria.PDF.Printing
             faxOptions->senderBillingCode = (long)Marshal.StringToHGlobalUni(_senderBillingCode);
         }
 
+        /// <summary>
+        /// Frees the native string buffers in the options structure and zeros each field, so a
+        /// second call releases nothing twice. It reads none of this object's fields.
+        /// </summary>
         internal unsafe void SetFaxOptions(_FaxOptions* faxOptions)
         {
 
