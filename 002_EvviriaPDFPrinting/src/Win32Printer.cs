@@ -15,7 +15,7 @@ namespace Evviria.PDF.Printing
         {
             _printer = printer;
             _paperSize = new PaperSize(this, printer.PaperName, printer.PaperCode, printer.PaperWidth, printer.PaperHeight);
-            _paperSource = new PaperSource("Automatically Select", printer.CreateDevMode().DefaultSource);
+            _paperSource = new PaperSource(printer.CreateDevMode().DefaultSource);
         }
 
         internal string Name

@@ -5,18 +5,9 @@ namespace Evviria.PDF.Printing
     /// </summary>
     public class PaperSource
     {
-        internal PaperSource(string name, int code)
+        internal PaperSource(int code)
         {
-            this.name = name;
             this.code = code;
-        }
-
-        public string Name
-        {
-            get
-            {
-                return this.name;
-            }
         }
 
         /// <summary>
@@ -35,7 +26,6 @@ namespace Evviria.PDF.Printing
             return devMode.DefaultSource != this.code;
         }
 
-        private string name;
         private int code;
     }
 }

@@ -131,12 +131,12 @@ internal partial class ThumbnailPanel
 
     /// <summary>
     /// A wheel turn the viewer received scrolls the thumbnails when the pointer is over this
-    /// panel.
+    /// panel and it shows a pane.
     /// </summary>
     private void PDFReader_NPScrollThumbnails(object sender, MouseEventArgs e)
     {
         Point point = this.PointToClient(Control.MousePosition);
-        if (this.Visible && this.ClientRectangle.Contains(point))
+        if (this.Visible && m_control != null && this.ClientRectangle.Contains(point))
             m_backButton_MouseWheel(this, new MouseEventArgs(e.Button, e.Clicks, point.X, point.Y, e.Delta));
     }
 }

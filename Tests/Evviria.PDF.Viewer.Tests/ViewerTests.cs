@@ -143,6 +143,10 @@ namespace Evviria.PDF.Viewer.Tests
             levels.DropDownItems["FitWidth"].PerformClick();
             int viewWidth = viewer.ClientSize.Width - viewer.Controls.OfType<VScrollBar>().First().Width;
             Assert.Equal((viewWidth - 20) / 595f, viewer.ZoomFactor, 4);
+            // The zoom box follows the fit zoom of the landscape page 2.
+            string zoomText = Item(PdfToolStripItems.ZoomValueTextBox).Text;
+            Click(PdfToolStripItems.NextPage);
+            Assert.NotEqual(zoomText, Item(PdfToolStripItems.ZoomValueTextBox).Text);
             levels.DropDownItems["ActualSize"].PerformClick();
             Assert.Equal(1f, viewer.ZoomFactor);
             // FormatZoomValue: one decimal from 10% to 100%, two below 10%.

@@ -526,3 +526,34 @@ internal partial class ThumbnailPanel : System.Windows.Forms.UserControl
     internal delegate void RestoreRequestedHandler(object sender, EventArgs e);
 }
 #endregion
+
+namespace Evviria.PDF.Viewer
+{
+    #region User defined internal classes.
+    #region Exception class with message.
+    /// <summary>
+    /// The constructor is internal, so only this assembly creates these arguments, and the
+    /// exception they carry is read-only.
+    /// </summary>
+    public class ExceptionOccurredEventArgs : EventArgs
+    {
+        private Exception m_Ex;
+
+        public Exception Exception
+        {
+            get
+            {
+                return m_Ex;
+            }
+        }
+
+        internal ExceptionOccurredEventArgs(Exception ex)
+        {
+            this.m_Ex = ex;
+        }
+    }
+    #endregion
+
+
+    #endregion
+}

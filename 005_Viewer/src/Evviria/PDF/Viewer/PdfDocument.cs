@@ -14,12 +14,12 @@ namespace Evviria.PDF.Viewer
         /// <summary>
         /// The path of the open file.
         /// </summary>
-        public string FilePath
+        internal string FilePath
         {
             get { return filePath; }
         }
 
-        public int PageCount
+        internal int PageCount
         {
             get { return pageCount; }
         }

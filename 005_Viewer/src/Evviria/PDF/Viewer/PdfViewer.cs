@@ -336,7 +336,6 @@ namespace Evviria.PDF.Viewer
             orientation = (Orientation)(((int)orientation + (clockwise ? 1 : 3)) % 4);
             ClearPageImages();
             ShowPage(currentPage);
-            Raise(ToolStripZoomValueChanged);
         }
 
         /// <summary>
@@ -529,10 +528,7 @@ namespace Evviria.PDF.Viewer
         private void ShowPage(int pageIndex)
         {
             currentPage = pageIndex;
-            if (document != null && zoomMode != Zoom.ZoomPercent)
-            {
-                zoomFactor = FitFactor();
-            }
+            FitZoom();
             UpdateView();
             scrolling = true;
             vScrollBar.Value = document == null ? 0 : Math.Min(Math.Max(0, pageRects[pageIndex].Top - Gap), Math.Max(0, vScrollBar.Maximum - vScrollBar.LargeChange + 1));
@@ -672,6 +668,16 @@ namespace Evviria.PDF.Viewer
         protected override void OnResize(EventArgs e)
         {
             base.OnResize(e);
+            FitZoom();
+            UpdateView();
+        }
+
+        /// <summary>
+        /// In a fit mode, takes the zoom that fits the current page and its view, and tells the
+        /// tool strip when it changed.
+        /// </summary>
+        private void FitZoom()
+        {
             if (document != null && zoomMode != Zoom.ZoomPercent)
             {
                 float factor = zoomFactor;
@@ -682,7 +688,6 @@ namespace Evviria.PDF.Viewer
                     Raise(ToolStripZoomValueChanged);
                 }
             }
-            UpdateView();
         }
 
         protected override void OnPaint(PaintEventArgs e)
