@@ -462,7 +462,11 @@ namespace Evviria.PDF.Viewer
             }
             if (!printing.CancelPrinting)
             {
-                new PrintJob(printerName, document.FilePath).Print();
+                // The job opens the file itself; disposing it closes that copy.
+                using (PrintJob printJob = new PrintJob(printerName, document.FilePath))
+                {
+                    printJob.Print();
+                }
             }
         }
 
