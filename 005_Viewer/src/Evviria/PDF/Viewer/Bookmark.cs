@@ -36,16 +36,16 @@ namespace Evviria.PDF.Viewer
         internal static List<Bookmark> Load(IntPtr document, IntPtr parent)
         {
             List<Bookmark> list = new List<Bookmark>();
-            for (IntPtr item = BookmarkNativeMethods.FPDFBookmark_GetFirstChild(document, parent); item != IntPtr.Zero; item = BookmarkNativeMethods.FPDFBookmark_GetNextSibling(document, item))
+            for (IntPtr item = ViewerNativeMethods.FPDFBookmark_GetFirstChild(document, parent); item != IntPtr.Zero; item = ViewerNativeMethods.FPDFBookmark_GetNextSibling(document, item))
             {
                 Bookmark bookmark = new Bookmark();
-                uint length = BookmarkNativeMethods.FPDFBookmark_GetTitle(item, null, 0);
+                uint length = ViewerNativeMethods.FPDFBookmark_GetTitle(item, null, 0);
                 byte[] buffer = new byte[length];
-                BookmarkNativeMethods.FPDFBookmark_GetTitle(item, buffer, length);
+                ViewerNativeMethods.FPDFBookmark_GetTitle(item, buffer, length);
                 // UTF-16LE with a terminating null.
                 bookmark.title = length > 2 ? System.Text.Encoding.Unicode.GetString(buffer, 0, (int)length - 2) : string.Empty;
-                IntPtr dest = BookmarkNativeMethods.FPDFBookmark_GetDest(document, item);
-                bookmark.pageIndex = dest == IntPtr.Zero ? -1 : BookmarkNativeMethods.FPDFDest_GetDestPageIndex(document, dest);
+                IntPtr dest = ViewerNativeMethods.FPDFBookmark_GetDest(document, item);
+                bookmark.pageIndex = dest == IntPtr.Zero ? -1 : ViewerNativeMethods.FPDFDest_GetDestPageIndex(document, dest);
                 bookmark.children = Load(document, item);
                 list.Add(bookmark);
             }

@@ -4,7 +4,8 @@ using System.Runtime.InteropServices;
 namespace Evviria.PDF.Viewer
 {
     /// <summary>
-    /// The PDFium calls only the viewer needs: text of a page, its search, and coordinates.
+    /// The PDFium calls only the viewer needs: text of a page, its search, coordinates, and the
+    /// outline.
     /// </summary>
     internal static class ViewerNativeMethods
     {
@@ -49,5 +50,20 @@ namespace Evviria.PDF.Viewer
 
         [DllImport("pdfium")]
         internal static extern bool FPDF_PageToDevice(IntPtr page, int startX, int startY, int sizeX, int sizeY, int rotate, double pageX, double pageY, out int deviceX, out int deviceY);
+
+        [DllImport("pdfium")]
+        internal static extern IntPtr FPDFBookmark_GetFirstChild(IntPtr document, IntPtr bookmark);
+
+        [DllImport("pdfium")]
+        internal static extern IntPtr FPDFBookmark_GetNextSibling(IntPtr document, IntPtr bookmark);
+
+        [DllImport("pdfium")]
+        internal static extern uint FPDFBookmark_GetTitle(IntPtr bookmark, byte[] buffer, uint bufferLength);
+
+        [DllImport("pdfium")]
+        internal static extern IntPtr FPDFBookmark_GetDest(IntPtr document, IntPtr bookmark);
+
+        [DllImport("pdfium")]
+        internal static extern int FPDFDest_GetDestPageIndex(IntPtr document, IntPtr dest);
     }
 }
