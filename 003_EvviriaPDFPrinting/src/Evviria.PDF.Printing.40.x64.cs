@@ -901,8 +901,8 @@ namespace Evviria.PDF.Printing
         internal unsafe void PrintRotated(int rotation, PrintJobPage printJobPage, int paperWidth, int paperHeight, double pageWidth, double pageHeight)
         {
             int dpiX = NativeMethods.a(printJobPage.Hdc, 88);
-            int width = (int)((double)NativeMethods.a(printJobPage.Hdc, 90) * pageHeight / 72.0);
-            int height = (int)((double)dpiX * pageWidth / 72.0);
+            int width = (int)((double)dpiX * pageHeight / 72.0);
+            int height = (int)((double)NativeMethods.a(printJobPage.Hdc, 90) * pageWidth / 72.0);
             if (this.scaleTo == ScaleTo.PrintableArea)
             {
                 int printableWidth = NativeMethods.a(printJobPage.Hdc, 8);

@@ -7,6 +7,7 @@ using System.Net;
 using System.Runtime.InteropServices;
 using System.Text;
 using System.Text.RegularExpressions;
+using System.Threading.Tasks;
 using Xunit;
 
 namespace Examples.Tests
@@ -46,6 +47,18 @@ namespace Examples.Tests
             HashSet<int> colours = this.Open(2, "008_PngImageExample", out file);
             Assert.Equal(2, file[25]); // PNG colour type 2: RGB
             Assert.True(colours.Count > 8);
+        }
+
+        // Eight users load the RGB page at once; each gets it and the image is whole.
+        [Fact]
+        public void UsersLoadingAPageAtOnceAllGetIt()
+        {
+            Task<string>[] loads = new Task<string>[8];
+            for (int i = 0; i < loads.Length; i++)
+                loads[i] = new WebClient().DownloadStringTaskAsync(this.host.Urls[2]);
+            Assert.All(loads, load => Assert.Contains("RasterizerOutput", load.Result));
+            byte[] file;
+            this.Open(2, "008_PngImageExample", out file);
         }
 
         // Gets the page as a browser does, then the image its RasterizerOutput shows; checks that

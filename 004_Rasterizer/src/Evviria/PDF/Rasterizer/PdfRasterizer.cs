@@ -9,7 +9,8 @@ namespace Evviria.PDF.Rasterizer
 	/// Renders the first page of a PDF document into an image file.
 	/// </summary>
 	/// <remarks>
-	///<b> Members of this class are not thread safe. </b> 
+	/// Loading and drawing run one at a time in a process: PDFium takes one caller at a time, and
+	/// the requests of a web page draw into the same file.
 	/// </remarks>
 	public class PdfRasterizer
 	{
@@ -17,6 +18,11 @@ namespace Evviria.PDF.Rasterizer
 		/// The file's bytes: PDFium reads them from memory, so paths go through managed file I/O.
 		/// </summary>
 		private byte[] data;
+
+		/// <summary>
+		/// Held while PDFium is used and while an image file is written.
+		/// </summary>
+		private static readonly object drawLock = new object();
 
 		/// <summary>
 		/// Loads a PDF document from a file.
@@ -34,8 +40,11 @@ namespace Evviria.PDF.Rasterizer
 				throw new PdfRasterizerException("Cannot read the file " + filePath + ".", ex);
 			}
 			GCHandle handle;
-			Pdfium.FPDF_CloseDocument(Open(out handle));
-			handle.Free();
+			lock (drawLock)
+			{
+				Pdfium.FPDF_CloseDocument(Open(out handle));
+				handle.Free();
+			}
 		}
 
 		/// <summary>
@@ -46,30 +55,33 @@ namespace Evviria.PDF.Rasterizer
 		/// <param name="imageSize">The image size.</param>
 		public void Draw(string fileName, ImageFormat imageFormat, ImageSize imageSize)
 		{
-			Bitmap bitmap;
-			GCHandle handle;
-			IntPtr document = Open(out handle);
-			try
+			lock (drawLock)
 			{
-				IntPtr page = Pdfium.FPDF_LoadPage(document, 0);
-				if (page == IntPtr.Zero)
+				Bitmap bitmap;
+				GCHandle handle;
+				IntPtr document = Open(out handle);
+				try
 				{
-					throw new PdfRasterizerException("The document has no pages.");
+					IntPtr page = Pdfium.FPDF_LoadPage(document, 0);
+					if (page == IntPtr.Zero)
+					{
+						throw new PdfRasterizerException("The document has no pages.");
+					}
+					Size size = imageSize.GetSize();
+					bitmap = Pdfium.RenderPage(page, size.Width, size.Height, 0, imageFormat.RenderFlags);
+					Pdfium.FPDF_ClosePage(page);
 				}
-				Size size = imageSize.GetSize();
-				bitmap = Pdfium.RenderPage(page, size.Width, size.Height, 0, imageFormat.RenderFlags);
-				Pdfium.FPDF_ClosePage(page);
-			}
-			finally
-			{
-				Pdfium.FPDF_CloseDocument(document);
-				handle.Free();
-			}
-			// libgdiplus does not map MONO_IOMAP paths, so images are saved through a stream.
-			using (bitmap)
-			using (FileStream stream = new FileStream(fileName, FileMode.Create))
-			{
-				imageFormat.Write(bitmap, stream);
+				finally
+				{
+					Pdfium.FPDF_CloseDocument(document);
+					handle.Free();
+				}
+				// libgdiplus does not map MONO_IOMAP paths, so images are saved through a stream.
+				using (bitmap)
+				using (FileStream stream = new FileStream(fileName, FileMode.Create))
+				{
+					imageFormat.Write(bitmap, stream);
+				}
 			}
 		}
 

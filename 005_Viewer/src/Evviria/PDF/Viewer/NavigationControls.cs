@@ -182,6 +182,7 @@ internal partial class ThumbnailPanel : System.Windows.Forms.UserControl
         {
             try
             {
+                this.m_PDFReader.NPScrollThumbnails -= this.PDFReader_NPScrollThumbnails;
                 CleanCode();
             }
             finally
@@ -312,7 +313,7 @@ internal partial class ThumbnailPanel : System.Windows.Forms.UserControl
         #endregion
 
         #endregion
-        // Through this handler the viewer's event holds a reference to this panel.
+        // Through this handler the viewer's event holds a reference to this panel until Dispose.
         this.m_PDFReader.NPScrollThumbnails += this.PDFReader_NPScrollThumbnails;
     }
 
