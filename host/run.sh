@@ -18,11 +18,11 @@ stop() {
   exit 0
 }
 trap stop INT TERM EXIT
-apps=(006_PngImageExample/PngImageWithUserPalette.aspx 007_GifImageExample/GifWithWebPalette.aspx
-      008_PngImageExample/PngRgbImage.aspx 009_PngImageExample/PngImageWithUserPalette.aspx)
+apps=(PngUserPaletteExample/PngImageWithUserPalette.aspx GifImageExample/GifWithWebPalette.aspx
+      PngRgbImageExample/PngRgbImage.aspx PngImageExample/PngImageWithUserPalette.aspx)
 servers=""
 for i in 0 1 2 3; do
-  dir=$root/${apps[i]%%/*}/src
+  dir=$root/Examples/${apps[i]%%/*}
   fcgi=$((base + 100 + i))
   # ASP.NET runs shadow copies of bin/; LD_LIBRARY_PATH lets them find bin/libpdfium.so.
   LD_LIBRARY_PATH=$dir/bin fastcgi-mono-server4 /applications=/:"$dir" \

@@ -25,7 +25,7 @@ namespace Examples.Tests
         public void PngWithUserPaletteHoldsOnlyTheEightColours()
         {
             byte[] file;
-            HashSet<int> colours = this.Open(0, "006_PngImageExample", out file);
+            HashSet<int> colours = this.Open(0, "PngUserPaletteExample", out file);
             Assert.Equal(3, file[25]); // PNG colour type 3: indexed
             Color[] palette = { Color.Black, Color.White, Color.Red, Color.Lime, Color.Blue, Color.Yellow, Color.Cyan, Color.Magenta };
             Assert.Subset(new HashSet<int>(Array.ConvertAll(palette, c => c.ToArgb())), colours);
@@ -35,7 +35,7 @@ namespace Examples.Tests
         public void GifHoldsOnlyWebSafeColours()
         {
             byte[] file;
-            HashSet<int> colours = this.Open(1, "007_GifImageExample", out file);
+            HashSet<int> colours = this.Open(1, "GifImageExample", out file);
             Assert.Equal("GIF8", Encoding.ASCII.GetString(file, 0, 4));
             Assert.All(colours, c => Assert.True((c >> 16 & 0xFF) % 51 == 0 && (c >> 8 & 0xFF) % 51 == 0 && (c & 0xFF) % 51 == 0));
         }
@@ -44,7 +44,7 @@ namespace Examples.Tests
         public void PngRgbIsTrueColour()
         {
             byte[] file;
-            HashSet<int> colours = this.Open(2, "008_PngImageExample", out file);
+            HashSet<int> colours = this.Open(2, "PngRgbImageExample", out file);
             Assert.Equal(2, file[25]); // PNG colour type 2: RGB
             Assert.True(colours.Count > 8);
         }
@@ -58,7 +58,7 @@ namespace Examples.Tests
                 loads[i] = new WebClient().DownloadStringTaskAsync(this.host.Urls[2]);
             Assert.All(loads, load => Assert.Contains("RasterizerOutput", load.Result));
             byte[] file;
-            this.Open(2, "008_PngImageExample", out file);
+            this.Open(2, "PngRgbImageExample", out file);
         }
 
         // Gets the page as a browser does, then the image its RasterizerOutput shows; checks that
@@ -72,7 +72,7 @@ namespace Examples.Tests
             Match img = Regex.Match(html, "<img id=\"RasterizerOutput\" src=\"(Output\\\\[^\"]+)\"");
             Assert.True(img.Success, html);
             string url = img.Groups[1].Value.Replace('\\', '/');
-            Assert.True(File.GetLastWriteTimeUtc(Path.Combine(this.host.Root, folder, "src", url)) > start);
+            Assert.True(File.GetLastWriteTimeUtc(Path.Combine(this.host.Root, "Examples", folder, url)) > start);
             file = web.DownloadData(new Uri(new Uri(this.host.Urls[app]), url));
             using (Bitmap image = new Bitmap(new Bitmap(new MemoryStream(file))))
             {

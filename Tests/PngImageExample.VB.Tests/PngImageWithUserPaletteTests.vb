@@ -31,7 +31,7 @@ Public Class PngImageWithUserPaletteTests
             Dim img As Match = Regex.Match(html, "<img id=""RasterizerOutput"" src=""(Output\\[^""]+)""")
             Assert.True(img.Success, html)
             Dim url As String = img.Groups(1).Value.Replace("\"c, "/"c)
-            Assert.True(File.GetLastWriteTimeUtc(Path.Combine(root, "009_PngImageExample/src", url)) > start)
+            Assert.True(File.GetLastWriteTimeUtc(Path.Combine(root, "Examples/PngImageExample", url)) > start)
             Dim png As Byte() = web.DownloadData(New Uri(New Uri(pageUrl), url))
             Assert.Equal(3, CInt(png(25))) ' PNG colour type 3: indexed
             Using image As New Bitmap(New Bitmap(New MemoryStream(png)))
