@@ -15,7 +15,7 @@ internal abstract class PaletteBuilder
 	{
 	}
 
-	virtual internal Rgb[] _Deleted
+	virtual internal Rgb[] Colors
 	{
 		// Returns the colors array itself, not a copy, so changes are shared.
 		get { return colors; }

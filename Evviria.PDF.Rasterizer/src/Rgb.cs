@@ -15,7 +15,7 @@ internal struct Rgb
 	/// <summary>
 	/// Reads and writes only the red component; g and b stay unchanged.
 	/// </summary>
-	internal byte _Deleted
+	internal byte Red
 	{
 		get { return r; }
 		set { r = value; }

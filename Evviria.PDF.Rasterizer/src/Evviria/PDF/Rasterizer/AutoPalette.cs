@@ -45,7 +45,7 @@ namespace Evviria.PDF.Rasterizer
 		}
 		#endregion
 
-		internal override PdfRasterizerAssignment _Deleted
+		internal override PdfRasterizerAssignment Assignment
 		{
 			get { return PdfRasterizerAssignment.Assigned; }
 		}

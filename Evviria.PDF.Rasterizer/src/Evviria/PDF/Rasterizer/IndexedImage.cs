@@ -30,7 +30,7 @@ namespace Evviria.PDF.Rasterizer
 			page.UnlockBits(data);
 
 			PaletteBuilder builder = palette.CreateBuilder();
-			if (palette._Deleted == PdfRasterizerAssignment.Assigned)
+			if (palette.Assignment == PdfRasterizerAssignment.Assigned)
 			{
 				for (int i = 0; i < bgra.Length; i += 4)
 				{
@@ -38,7 +38,7 @@ namespace Evviria.PDF.Rasterizer
 				}
 			}
 			builder.Build();
-			Rgb[] colors = builder._Deleted;
+			Rgb[] colors = builder.Colors;
 
 			// Error carried to each pixel, in the same B, G, R, A slots as bgra.
 			float[] error = new float[bgra.Length];

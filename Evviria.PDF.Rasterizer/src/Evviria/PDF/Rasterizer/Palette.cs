@@ -15,7 +15,7 @@ namespace Evviria.PDF.Rasterizer
 		/// Each concrete palette supplies its own assignment state; AutoPalette always reports
 		/// Assigned.
 		/// </summary>
-		internal abstract PdfRasterizerAssignment _Deleted { get; }
+		internal abstract PdfRasterizerAssignment Assignment { get; }
 
 		/// <summary>
 		/// Creates the builder that maps the page's colours to this palette.

@@ -21,7 +21,7 @@ namespace Evviria.PDF.Rasterizer
 			}
 		}
 
-		internal override PdfRasterizerAssignment _Deleted
+		internal override PdfRasterizerAssignment Assignment
 		{
 			get { return PdfRasterizerAssignment.Fixed; }
 		}

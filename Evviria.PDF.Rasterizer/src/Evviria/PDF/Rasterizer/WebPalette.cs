@@ -17,7 +17,7 @@ namespace Evviria.PDF.Rasterizer
 			return result;
 		}
 
-		internal override PdfRasterizerAssignment _Deleted
+		internal override PdfRasterizerAssignment Assignment
 		{
 			get { return PdfRasterizerAssignment.Fixed; }
 		}

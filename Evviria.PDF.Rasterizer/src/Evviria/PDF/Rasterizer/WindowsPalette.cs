@@ -16,7 +16,7 @@ namespace Evviria.PDF.Rasterizer
 			new Rgb(0, 255, 255), new Rgb(255, 255, 255)
 		};
 
-		internal override PdfRasterizerAssignment _Deleted
+		internal override PdfRasterizerAssignment Assignment
 		{
 			get { return PdfRasterizerAssignment.Fixed; }
 		}
