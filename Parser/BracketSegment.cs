@@ -50,8 +50,7 @@ partial class BracketSegment: Node
     {
         get
         {
-            Node object_ = _elements[index];
-            return object_;
+            return _elements[index];
         }
     }
 
@@ -59,8 +58,7 @@ partial class BracketSegment: Node
     {
         get 
         {
-            int GenerationNumber_ = _genNum;
-            return GenerationNumber_; 
+            return _genNum;
         }
     }
 
@@ -68,8 +66,7 @@ partial class BracketSegment: Node
     {
         get 
         {
-            int ObjectNumber_ = _objNum;
-            return ObjectNumber_; 
+            return _objNum;
         }
     }
 
@@ -77,8 +74,7 @@ partial class BracketSegment: Node
     {
         get 
         {
-            int EndingPosition_ = _endOffset;
-            return EndingPosition_; 
+            return _endOffset;
         }
     }
 
