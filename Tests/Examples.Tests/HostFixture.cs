@@ -12,7 +12,7 @@ namespace Examples.Tests
         public readonly string Root = AppDomain.CurrentDomain.BaseDirectory;
 
         /// <summary>
-        /// The page addresses the script prints, 006 to 009.
+        /// The page addresses the script prints, in the order of its list of example pages.
         /// </summary>
         public readonly string[] Urls = new string[4];
 

@@ -8,7 +8,7 @@ Imports Xunit
 
 Public Class PngImageWithUserPaletteTests
 
-    ' Starts host/run.sh (ports 28916..28919), gets the 009 page as a browser does, then the image
+    ' Starts host/run.sh (ports 28916..28919), gets the Visual Basic page as a browser does, then the image
     ' it shows; the page must have just written it into its Output folder as an indexed 595x841 PNG
     ' whose pixels are all user palette colours, the page's red rectangle among them.
     <Fact>
