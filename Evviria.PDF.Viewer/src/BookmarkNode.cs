@@ -85,32 +85,32 @@ internal partial class BookmarkNode: UserControl
     [System.ComponentModel.Category("PDF Viewer")]
     [System.ComponentModel.Browsable(true)]
     [System.ComponentModel.Description("")]
-    internal event ap BookmarkAction
+    internal event BookmarkActionEventHandler BookmarkAction
     {
         // Synchronized accessors lock on the instance so concurrent add and remove cannot lose a
         // subscriber.
         [MethodImpl(MethodImplOptions.Synchronized)]
         add
         {
-            bookmarkActionHandler = (ap)System.Delegate.Combine(bookmarkActionHandler, value);
+            bookmarkActionHandler = (BookmarkActionEventHandler)System.Delegate.Combine(bookmarkActionHandler, value);
         }
         [MethodImpl(MethodImplOptions.Synchronized)]
         remove
         {
-            bookmarkActionHandler = (ap)System.Delegate.Remove(bookmarkActionHandler, value);
+            bookmarkActionHandler = (BookmarkActionEventHandler)System.Delegate.Remove(bookmarkActionHandler, value);
         }
     }
 
     [System.Runtime.CompilerServices.SpecialName]
-    protected void OnBookmarkAction(object sender, ao e)
+    protected void OnBookmarkAction(object sender, BookmarkActionEventArgs e)
     {
         // The handler is copied to a local so a concurrent unsubscribe between the null check and
         // the call cannot cause a null invocation.
-        ap handler = bookmarkActionHandler;
+        BookmarkActionEventHandler handler = bookmarkActionHandler;
         if (handler != null)
             handler(sender, e);
     }
-    private ap bookmarkActionHandler;
+    private BookmarkActionEventHandler bookmarkActionHandler;
 
     private Container components;
 
@@ -122,7 +122,7 @@ internal partial class BookmarkNode: UserControl
 
     private ToolTip toolTip;
 
-    private @as bookmarkPanel;
+    private BookmarkPanel bookmarkPanel;
 
     private Evviria.PDF.Viewer.Bookmark bookmark;
 
@@ -254,7 +254,7 @@ internal partial class BookmarkNode: UserControl
     /// A row of the bookmark tree: the expand arrow (shown when the bookmark has children), an
     /// icon and the title, indented 16 pixels per level. Children start collapsed.
     /// </summary>
-    internal BookmarkNode(@as panel, Evviria.PDF.Viewer.Bookmark bookmark, BookmarkNode parent, int level)
+    internal BookmarkNode(BookmarkPanel panel, Evviria.PDF.Viewer.Bookmark bookmark, BookmarkNode parent, int level)
     {
         this.bookmarkPanel = panel;
         this.bookmark = bookmark;
@@ -374,7 +374,7 @@ internal partial class BookmarkNode: UserControl
     // A click on the title goes to the bookmark's page.
     private void b(object sender, EventArgs e)
     {
-        OnBookmarkAction(this, new ao(bookmark));
+        OnBookmarkAction(this, new BookmarkActionEventArgs(bookmark));
     }
 
     // The pointer over the title shows the arrow hot.

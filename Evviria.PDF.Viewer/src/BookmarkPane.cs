@@ -4,7 +4,7 @@ using System.Windows.Forms;
 internal partial class BookmarkPane: System.Windows.Forms.UserControl
 {
 
-    internal @as BookmarkPanel
+    internal BookmarkPanel BookmarkPanel
     {
         get
         {
@@ -66,7 +66,7 @@ internal partial class BookmarkPane: System.Windows.Forms.UserControl
     }
 
 
-    private @as bookmarkPanel;
+    private BookmarkPanel bookmarkPanel;
 
     private System.Windows.Forms.HScrollBar horizontalScrollBar;
 
@@ -106,7 +106,7 @@ internal partial class BookmarkPane: System.Windows.Forms.UserControl
                 var location = new System.Drawing.Point(-this.scrollOffset, 0);
                 bookmarkPanel.Location = location;
             }
-            bookmarkPanel.x();
+            bookmarkPanel.LayOutNodes();
         }
         catch (Exception ex)
         {
@@ -127,13 +127,13 @@ internal partial class BookmarkPane: System.Windows.Forms.UserControl
     private void a()
     {
         this.BackColor = System.Drawing.Color.White;
-        bookmarkPanel = new @as(this, viewer);
+        bookmarkPanel = new BookmarkPanel(this, viewer);
         horizontalScrollBar = new System.Windows.Forms.HScrollBar();
         verticalScrollBar = new System.Windows.Forms.VScrollBar();
         verticalScrollBar.SmallChange = 16;
         horizontalScrollBar.SmallChange = 16;
         horizontalScrollBar.Scroll += new System.Windows.Forms.ScrollEventHandler(this.HandleHorizontalScroll);
-        verticalScrollBar.ValueChanged += delegate { bookmarkPanel.x(); };
+        verticalScrollBar.ValueChanged += delegate { bookmarkPanel.LayOutNodes(); };
         this.Controls.Add(verticalScrollBar);
         this.Controls.Add(horizontalScrollBar);
         this.Controls.Add(bookmarkPanel);
@@ -146,7 +146,7 @@ internal partial class BookmarkPane: System.Windows.Forms.UserControl
     /// </summary>
     private void a(object sender, System.EventArgs e)
     {
-        bookmarkPanel.x();
+        bookmarkPanel.LayOutNodes();
         System.Drawing.Size content = bookmarkPanel.ContentSize;
         bool rightToLeft = RightToLeft == System.Windows.Forms.RightToLeft.Yes;
         int width = Math.Max(Width - ScrollBarSize, 1);

@@ -86,9 +86,9 @@ internal partial class ThumbnailPanel
     {
         try
         {
-            @as panel = m_bookmarkView.BookmarkPanel;
+            BookmarkPanel panel = m_bookmarkView.BookmarkPanel;
             if (panel.SelectedNode != null)
-                panel.GoToBookmark(this, new ao(panel.SelectedNode.Bookmark));
+                panel.GoToBookmark(this, new BookmarkActionEventArgs(panel.SelectedNode.Bookmark));
         }
         catch (Exception ex)
         {

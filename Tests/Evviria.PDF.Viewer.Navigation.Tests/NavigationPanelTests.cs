@@ -55,7 +55,7 @@ public class NavigationPanelTests : IDisposable
     public void BookmarksAreTheOutlineAndGoToTheirPages()
     {
         Assert.Equal(NavigationPane.Bookmark, panel.VisibleNavigationPane);
-        @as tree = Frame.BookmarkView.BookmarkPanel;
+        BookmarkPanel tree = Frame.BookmarkView.BookmarkPanel;
         Assert.Equal(new[] { "Page 1: Colours", "Page 2: Landscape" }, tree.Nodes.Select(n => n.Title));
         Raise(tree.Nodes[1].Controls.OfType<Label>().Single(), "OnClick", EventArgs.Empty);
         Assert.Equal(1, viewer.CurrentPageIndex);

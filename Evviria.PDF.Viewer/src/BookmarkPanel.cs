@@ -7,7 +7,7 @@ using System.Windows.Forms;
 /// The bookmark panel inside BookmarkPane: one BookmarkNode per outline entry, depth first; it
 /// lays out the shown nodes and keeps the selection.
 /// </summary>
-internal class @as : Panel
+internal class BookmarkPanel : Panel
 {
     private BookmarkPane pane;
 
@@ -19,7 +19,7 @@ internal class @as : Panel
 
     private Size contentSize;
 
-    internal @as(BookmarkPane pane, Evviria.PDF.Viewer.PdfViewer viewer)
+    internal BookmarkPanel(BookmarkPane pane, Evviria.PDF.Viewer.PdfViewer viewer)
     {
         this.pane = pane;
         this.viewer = viewer;
@@ -44,7 +44,7 @@ internal class @as : Panel
     }
 
     /// <summary>
-    /// Width of the widest shown node and height of all of them, as x() last laid them out.
+    /// Width of the widest shown node and height of all of them, as LayOutNodes() last laid them out.
     /// </summary>
     internal Size ContentSize
     {
@@ -59,7 +59,7 @@ internal class @as : Panel
         foreach (Evviria.PDF.Viewer.Bookmark bookmark in bookmarks)
         {
             BookmarkNode node = new BookmarkNode(this, bookmark, parent, level);
-            node.BookmarkAction += new ap(this.GoToBookmark);
+            node.BookmarkAction += new BookmarkActionEventHandler(this.GoToBookmark);
             nodes.Add(node);
             this.Controls.Add(node);
             AddNodes(bookmark.Children, node, level + 1);
@@ -70,7 +70,7 @@ internal class @as : Panel
     /// Lays the shown nodes out one under the other from the pane's vertical scroll value, right
     /// aligned when right to left; hides the others.
     /// </summary>
-    internal void x()
+    internal void LayOutNodes()
     {
         int top = -pane.VerticalScrollBar.Value;
         int y = top;
@@ -122,7 +122,7 @@ internal class @as : Panel
                     SelectNode(selectedNode.ParentNode);
                 break;
             case Keys.Enter:
-                GoToBookmark(this, new ao(selectedNode.Bookmark));
+                GoToBookmark(this, new BookmarkActionEventArgs(selectedNode.Bookmark));
                 break;
         }
         e.Handled = true;
@@ -161,7 +161,7 @@ internal class @as : Panel
         pane.HandleLayoutChanged(this, EventArgs.Empty);
     }
 
-    internal void GoToBookmark(object sender, ao e)
+    internal void GoToBookmark(object sender, BookmarkActionEventArgs e)
     {
         try
         {

@@ -3,11 +3,11 @@ using System;
 /// <summary>
 /// Event data of a bookmark action: the bookmark whose page is to be shown.
 /// </summary>
-internal class ao : EventArgs
+internal class BookmarkActionEventArgs : EventArgs
 {
     private Evviria.PDF.Viewer.Bookmark bookmark;
 
-    internal ao(Evviria.PDF.Viewer.Bookmark bookmark)
+    internal BookmarkActionEventArgs(Evviria.PDF.Viewer.Bookmark bookmark)
     {
         this.bookmark = bookmark;
     }

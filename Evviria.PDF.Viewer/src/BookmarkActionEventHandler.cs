@@ -1,4 +1,4 @@
 /// <summary>
 /// Handles a bookmark node's action (its title clicked, or Enter on it).
 /// </summary>
-internal delegate void ap(object sender, ao e);
+internal delegate void BookmarkActionEventHandler(object sender, BookmarkActionEventArgs e);
