@@ -1,0 +1,179 @@
+using System;
+using System.Runtime.InteropServices;
+
+namespace Evviria.PDF.Printing
+{
+    /// <summary>
+    /// One page of a print job. Its settings come from its own options once they exist, and
+    /// otherwise from the job's options.
+    /// </summary>
+    public class PrintJobPage
+    {
+        public InputPdfPage InputPdfPage
+        {
+            get
+            {
+                return this.inputPdfPage;
+            }
+        }
+        /// <summary>
+        /// Reading this property creates per-page options and stores them. From then on every
+        /// Inherited* property, and the paper size, source and scaling used by Print, read these
+        /// options instead of the job's, even if the caller changes nothing.
+        /// </summary>
+        public PrintJobPagePrintOptions PrintOptions
+        {
+            get
+            {
+                if (this.printOptions == null)
+                {
+                    this.printOptions = new PrintJobPagePrintOptions(this.printJob);
+                }
+                return this.printOptions;
+            }
+        }
+
+        internal PrintJobPage(PrintJob printJob, InputPdfPage inputPdfPage)
+        {
+            this.printJob = printJob;
+            this.inputPdfPage = inputPdfPage;
+        }
+        
+        
+        internal unsafe IntPtr Hdc
+        {
+            get
+            {
+                return this.printJob.PrinterHdc;
+            }
+        }
+        
+        
+        /// <summary>
+        /// A null printOptions means the page has no options of its own, so the job-wide value is
+        /// used.
+        /// </summary>
+        internal VerticalAlign InheritedVerticalAlign
+        {
+            get
+            {
+                PrintJobPagePrintOptions options = this.printOptions;
+                if (options != null)
+                {
+                    return options.VerticalAlign;
+                }
+                return this.printJob.PrintOptions.VerticalAlign;
+            }
+        }
+        
+        
+        internal HorizontalAlign InheritedHorizontalAlign
+        {
+            get
+            {
+                PrintJobPagePrintOptions options = this.printOptions;
+                if (options != null)
+                {
+                    return options.HorizontalAlign;
+                }
+                return this.printJob.PrintOptions.HorizontalAlign;
+            }
+        }
+        
+        
+        internal PageOrientation InheritedOrientation
+        {
+            get
+            {
+                PrintJobPagePrintOptions options = this.printOptions;
+                if (options != null)
+                {
+                    return options.Orientation;
+                }
+                return this.printJob.PrintOptions.Orientation;
+            }
+        }
+
+        internal bool InheritedPrintAnnotations
+        {
+            [return: MarshalAs(UnmanagedType.U1)]
+            get
+            {
+                PrintJobPagePrintOptions options = this.printOptions;
+                if (options != null)
+                {
+                    return options.PrintAnnotations;
+                }
+                return this.printJob.PrintOptions.PrintAnnotations;
+            }
+        }
+
+        internal PrintJob PrintJob
+        {
+            get
+            {
+                return this.printJob;
+            }
+        }
+        
+        
+        /// <summary>
+        /// Resolves paper size, source and scaling for this page, pushes a changed paper setup to
+        /// the device, then brackets the scaling's drawing between NativeMethods.a and
+        /// NativeMethods.b on the printer device context.
+        /// </summary>
+        internal unsafe void Print()
+        {
+            PaperSize paperSize;
+            PrintJobPagePrintOptions sizeOptions = this.printOptions;
+            if (sizeOptions != null)
+            {
+                paperSize = sizeOptions.PaperSize;
+            }
+            else
+            {
+                paperSize = this.printJob.PrintOptions.PaperSize;
+            }
+            PrintJobPagePrintOptions sourceOptions = this.printOptions;
+            PaperSource paperSource;
+            if (sourceOptions != null)
+            {
+                paperSource = sourceOptions.PaperSource;
+            }
+            else
+            {
+                paperSource = this.printJob.PrintOptions.PaperSource;
+            }
+            PrintJobPagePrintOptions scalingOptions = this.printOptions;
+            PageScaling scaling;
+            if (scalingOptions != null)
+            {
+                scaling = scalingOptions.Scaling;
+            }
+            else
+            {
+                scaling = this.printJob.PrintOptions.Scaling;
+            }
+            // The device mode is rewritten and reapplied only when either setting reports through
+            // b() that it differs. Otherwise the device keeps its current setup. Both values are
+            // written even if only one differs.
+            if (paperSize.b(this.printJob.PrintOptions.DevMode) || paperSource.b(this.printJob.PrintOptions.DevMode))
+            {
+                paperSize.a(this.printJob.PrintOptions.DevMode);
+                paperSource.a(this.printJob.PrintOptions.DevMode);
+                NativeMethods.a(this.printJob.PrinterHdc, this.printJob.PrintOptions.DevMode);
+            }
+            // The paper setup has to be in place before this call so the new size applies to the
+            // page about to be drawn, and before scaling reads the paper size from the device
+            // context.
+            NativeMethods.a(this.printJob.PrinterHdc);
+            scaling.Print(this);
+            NativeMethods.b(this.printJob.PrinterHdc);
+        }
+
+        
+        private PrintJob printJob;
+        private InputPdfPage inputPdfPage;
+        private PrintJobPagePrintOptions printOptions = null;
+    }
+}
