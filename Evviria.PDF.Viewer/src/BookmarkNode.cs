@@ -166,20 +166,20 @@ internal partial class BookmarkNode: UserControl
     {
         if (expandPictureBox != null)
         {
-            expandPictureBox.Click -= new EventHandler(this.e);
-            expandPictureBox.MouseDown -= new MouseEventHandler(this.c);
+            expandPictureBox.Click -= new EventHandler(this.HandleExpandClick);
+            expandPictureBox.MouseDown -= new MouseEventHandler(this.HandleExpandMouseDown);
         }
         if (titleLabel != null)
         {
-            titleLabel.MouseEnter -= new EventHandler(this.d);
-            titleLabel.MouseLeave -= new EventHandler(this.c);
-            titleLabel.Click -= new EventHandler(this.b);
-            titleLabel.MouseDown -= new MouseEventHandler(this.d);
+            titleLabel.MouseEnter -= new EventHandler(this.HandleTitleMouseEnter);
+            titleLabel.MouseLeave -= new EventHandler(this.HandleTitleMouseLeave);
+            titleLabel.Click -= new EventHandler(this.HandleTitleClick);
+            titleLabel.MouseDown -= new MouseEventHandler(this.SelectOnMouseDown);
         }
         if (iconPictureBox != null)
-            iconPictureBox.MouseDown -= new MouseEventHandler(this.b);
+            iconPictureBox.MouseDown -= new MouseEventHandler(this.HandleIconMouseDown);
         this.Paint -= new PaintEventHandler(this.HandlePaint);
-        this.MouseDown -= new MouseEventHandler(this.a);
+        this.MouseDown -= new MouseEventHandler(this.HandleMouseDown);
         this.KeyDown -= new KeyEventHandler(this.HandleKeyDown);
         Container container = components;
         if (container != null)
@@ -209,7 +209,7 @@ internal partial class BookmarkNode: UserControl
 
     private void HandlePaint(object sender, System.Windows.Forms.PaintEventArgs e)
     {
-        this.a(e.Graphics);
+        this.DrawFocusRectangle(e.Graphics);
     }
 
     private void HandleKeyDown(object sender, KeyEventArgs e)
@@ -280,15 +280,15 @@ internal partial class BookmarkNode: UserControl
         toolTip.SetToolTip(titleLabel, bookmark.Title);
         this.BackColor = Color.White;
         this.Controls.AddRange(new Control[] { expandPictureBox, iconPictureBox, titleLabel });
-        expandPictureBox.Click += new EventHandler(this.e);
-        expandPictureBox.MouseDown += new MouseEventHandler(this.c);
-        titleLabel.MouseEnter += new EventHandler(this.d);
-        titleLabel.MouseLeave += new EventHandler(this.c);
-        titleLabel.Click += new EventHandler(this.b);
-        titleLabel.MouseDown += new MouseEventHandler(this.d);
-        iconPictureBox.MouseDown += new MouseEventHandler(this.b);
+        expandPictureBox.Click += new EventHandler(this.HandleExpandClick);
+        expandPictureBox.MouseDown += new MouseEventHandler(this.HandleExpandMouseDown);
+        titleLabel.MouseEnter += new EventHandler(this.HandleTitleMouseEnter);
+        titleLabel.MouseLeave += new EventHandler(this.HandleTitleMouseLeave);
+        titleLabel.Click += new EventHandler(this.HandleTitleClick);
+        titleLabel.MouseDown += new MouseEventHandler(this.SelectOnMouseDown);
+        iconPictureBox.MouseDown += new MouseEventHandler(this.HandleIconMouseDown);
         this.Paint += new PaintEventHandler(this.HandlePaint);
-        this.MouseDown += new MouseEventHandler(this.a);
+        this.MouseDown += new MouseEventHandler(this.HandleMouseDown);
         this.KeyDown += new KeyEventHandler(this.HandleKeyDown);
         this.RightToLeftChanged += new EventHandler(this.FlipArrowImages);
     }
@@ -349,22 +349,22 @@ internal partial class BookmarkNode: UserControl
     }
 
     // Mouse down on the node or its parts selects it; the right button opens the panel's menu.
-    private void a(object sender, MouseEventArgs e)
+    private void HandleMouseDown(object sender, MouseEventArgs e)
     {
-        d(sender, e);
+        SelectOnMouseDown(sender, e);
     }
 
-    private void b(object sender, MouseEventArgs e)
+    private void HandleIconMouseDown(object sender, MouseEventArgs e)
     {
-        d(sender, e);
+        SelectOnMouseDown(sender, e);
     }
 
-    private void c(object sender, MouseEventArgs e)
+    private void HandleExpandMouseDown(object sender, MouseEventArgs e)
     {
-        d(sender, e);
+        SelectOnMouseDown(sender, e);
     }
 
-    private void d(object sender, MouseEventArgs e)
+    private void SelectOnMouseDown(object sender, MouseEventArgs e)
     {
         bookmarkPanel.SelectNode(this);
         if (e.Button == MouseButtons.Right && bookmarkPanel.ContextMenu != null)
@@ -372,23 +372,23 @@ internal partial class BookmarkNode: UserControl
     }
 
     // A click on the title goes to the bookmark's page.
-    private void b(object sender, EventArgs e)
+    private void HandleTitleClick(object sender, EventArgs e)
     {
         OnBookmarkAction(this, new BookmarkActionEventArgs(bookmark));
     }
 
     // The pointer over the title shows the arrow hot.
-    private void d(object sender, EventArgs e)
+    private void HandleTitleMouseEnter(object sender, EventArgs e)
     {
         expandPictureBox.Image = expanded ? expandedHotImage : collapsedHotImage;
     }
 
-    private void c(object sender, EventArgs e)
+    private void HandleTitleMouseLeave(object sender, EventArgs e)
     {
         Expanded = expanded;
     }
 
-    private void e(object sender, EventArgs e)
+    private void HandleExpandClick(object sender, EventArgs e)
     {
         bookmarkPanel.Expand(this, !expanded);
     }
@@ -396,7 +396,7 @@ internal partial class BookmarkNode: UserControl
     /// <summary>
     /// The selected node gets a focus rectangle around its title.
     /// </summary>
-    private void a(Graphics graphics)
+    private void DrawFocusRectangle(Graphics graphics)
     {
         if (bookmarkPanel.SelectedNode == this)
             ControlPaint.DrawFocusRectangle(graphics, Rectangle.Inflate(titleLabel.Bounds, 1, 1));
