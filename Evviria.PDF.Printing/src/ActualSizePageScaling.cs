@@ -19,8 +19,8 @@ namespace Evviria.PDF.Printing
         /// </summary>
         internal override unsafe void Print(PrintJobPage printJobPage)
         {
-            int paperWidth = NativeMethods.a(printJobPage.Hdc, 110);
-            int paperHeight = NativeMethods.a(printJobPage.Hdc, 111);
+            int paperWidth = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 110);
+            int paperHeight = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 111);
             OrientationType type = printJobPage.InheritedOrientation.Type;
             // A fixed orientation is compared with the paper's shape. With Auto, the page's own
             // shape is compared with it instead.
@@ -63,10 +63,10 @@ namespace Evviria.PDF.Printing
         /// </summary>
         private unsafe void PrintNormal(PrintJobPage printJobPage, int paperWidth, int paperHeight)
         {
-            int offsetX = NativeMethods.a(printJobPage.Hdc, 112);
-            int offsetY = NativeMethods.a(printJobPage.Hdc, 113);
-            int dpiX = NativeMethods.a(printJobPage.Hdc, 88);
-            int dpiY = NativeMethods.a(printJobPage.Hdc, 90);
+            int offsetX = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 112);
+            int offsetY = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 113);
+            int dpiX = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 88);
+            int dpiY = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 90);
             int width = (int)((double)printJobPage.InputPdfPage.Width * (double)dpiX / 72.0);
             int height = (int)((double)printJobPage.InputPdfPage.Height * (double)dpiY / 72.0);
             HorizontalAlign inheritedHorizontalAlign = printJobPage.InheritedHorizontalAlign;
@@ -128,10 +128,10 @@ namespace Evviria.PDF.Printing
         /// </summary>
         private unsafe void PrintRotated(int rotation, PrintJobPage printJobPage, int paperWidth, int paperHeight)
         {
-            int offsetX = NativeMethods.a(printJobPage.Hdc, 112);
-            int offsetY = NativeMethods.a(printJobPage.Hdc, 113);
-            int dpiX = NativeMethods.a(printJobPage.Hdc, 88);
-            int dpiY = NativeMethods.a(printJobPage.Hdc, 90);
+            int offsetX = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 112);
+            int offsetY = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 113);
+            int dpiX = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 88);
+            int dpiY = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 90);
             int width = (int)((double)printJobPage.InputPdfPage.Height * (double)dpiX / 72.0);
             int height = (int)((double)printJobPage.InputPdfPage.Width * (double)dpiY / 72.0);
             HorizontalAlign inheritedHorizontalAlign = printJobPage.InheritedHorizontalAlign;

@@ -83,8 +83,8 @@ namespace Evviria.PDF.Printing
         /// </summary>
         internal override unsafe void Print(PrintJobPage printJobPage)
         {
-            int paperWidth = NativeMethods.a(printJobPage.Hdc, 110);
-            int paperHeight = NativeMethods.a(printJobPage.Hdc, 111);
+            int paperWidth = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 110);
+            int paperHeight = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 111);
             OrientationType type = printJobPage.InheritedOrientation.Type;
             if (type != OrientationType.Auto)
             {
@@ -125,14 +125,14 @@ namespace Evviria.PDF.Printing
         /// </summary>
         internal unsafe void PrintNormal(PrintJobPage printJobPage, int paperWidth, int paperHeight, double pageWidth, double pageHeight)
         {
-            int width = (int)((double)NativeMethods.a(printJobPage.Hdc, 88) * pageWidth / 72.0);
-            int height = (int)((double)NativeMethods.a(printJobPage.Hdc, 90) * pageHeight / 72.0);
+            int width = (int)((double)NativeMethods.GetDeviceCaps(printJobPage.Hdc, 88) * pageWidth / 72.0);
+            int height = (int)((double)NativeMethods.GetDeviceCaps(printJobPage.Hdc, 90) * pageHeight / 72.0);
             if (this.scaleTo == ScaleTo.PrintableArea)
             {
                 // Printable-area layouts place the page relative to the printable area's own
                 // origin, so no paper offset is subtracted later.
-                int printableWidth = NativeMethods.a(printJobPage.Hdc, 8);
-                int printableHeight = NativeMethods.a(printJobPage.Hdc, 10);
+                int printableWidth = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 8);
+                int printableHeight = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 10);
                 // Shrinking happens if either dimension is too large. Expanding needs both
                 // dimensions smaller. A page that exactly matches one side is never expanded. For
                 // example, 5100 x 6000 in a 5100 x 6600 area is left at actual size.
@@ -163,13 +163,13 @@ namespace Evviria.PDF.Printing
         /// </summary>
         internal unsafe void PrintRotated(int rotation, PrintJobPage printJobPage, int paperWidth, int paperHeight, double pageWidth, double pageHeight)
         {
-            int dpiX = NativeMethods.a(printJobPage.Hdc, 88);
+            int dpiX = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 88);
             int width = (int)((double)dpiX * pageHeight / 72.0);
-            int height = (int)((double)NativeMethods.a(printJobPage.Hdc, 90) * pageWidth / 72.0);
+            int height = (int)((double)NativeMethods.GetDeviceCaps(printJobPage.Hdc, 90) * pageWidth / 72.0);
             if (this.scaleTo == ScaleTo.PrintableArea)
             {
-                int printableWidth = NativeMethods.a(printJobPage.Hdc, 8);
-                int printableHeight = NativeMethods.a(printJobPage.Hdc, 10);
+                int printableWidth = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 8);
+                int printableHeight = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 10);
                 if ((this.autoShrink && (width > printableWidth || height > printableHeight)) || (this.autoExpand && width < printableWidth && height < printableHeight))
                 {
                     this.PrintFittedOnPrintableArea(rotation, printJobPage, printableWidth, printableHeight, width, height);
@@ -198,8 +198,8 @@ namespace Evviria.PDF.Printing
         /// </summary>
         private unsafe void PrintActualOnPage(int rotation, PrintJobPage printJobPage, int areaWidth, int areaHeight, int width, int height)
         {
-            int offsetX = NativeMethods.a(printJobPage.Hdc, 112);
-            int offsetY = NativeMethods.a(printJobPage.Hdc, 113);
+            int offsetX = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 112);
+            int offsetY = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 113);
             HorizontalAlign inheritedHorizontalAlign = printJobPage.InheritedHorizontalAlign;
             int x;
             if (inheritedHorizontalAlign != HorizontalAlign.Left)
@@ -322,8 +322,8 @@ namespace Evviria.PDF.Printing
             int scaledHeight = (int)((double)sourceHeight * (double)scale);
             // Paper offsets are read only after scaling, so they shift the position but do not
             // shrink the fitted size.
-            int offsetX = NativeMethods.a(printJobPage.Hdc, 112);
-            int offsetY = NativeMethods.a(printJobPage.Hdc, 113);
+            int offsetX = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 112);
+            int offsetY = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 113);
             HorizontalAlign inheritedHorizontalAlign = printJobPage.InheritedHorizontalAlign;
             int x;
             if (inheritedHorizontalAlign != HorizontalAlign.Left)

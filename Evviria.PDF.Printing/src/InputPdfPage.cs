@@ -19,7 +19,7 @@ namespace Evviria.PDF.Printing
             void* value = this.page;
             if (value != null)
             {
-                NativeMethods.d(value);
+                NativeMethods.ClosePage(value);
                 this.page = null;
             }
             this.pageList = null;
@@ -35,7 +35,7 @@ namespace Evviria.PDF.Printing
                 {
                     // Reading the size opens the native page through FpdfPage if it is not already
                     // open.
-                    double? value = new double?(NativeMethods.e(this.FpdfPage));
+                    double? value = new double?(NativeMethods.GetPageHeight(this.FpdfPage));
                     this.height = value;
                 }
                 return this.height.Value;
@@ -48,7 +48,7 @@ namespace Evviria.PDF.Printing
             {
                 if (this.width == null)
                 {
-                    double? value = new double?(NativeMethods.f(this.FpdfPage));
+                    double? value = new double?(NativeMethods.GetPageWidth(this.FpdfPage));
                     this.width = value;
                 }
                 return this.width.Value;
@@ -74,7 +74,7 @@ namespace Evviria.PDF.Printing
             {
                 if (this.page == null)
                 {
-                    this.page = NativeMethods.a(this.pageList.Document.DocumentPtr, this.pageIndex);
+                    this.page = NativeMethods.LoadPage(this.pageList.Document.DocumentPtr, this.pageIndex);
                 }
                 return this.page;
             }
@@ -90,7 +90,7 @@ namespace Evviria.PDF.Printing
             void* value = this.page;
             if (value != null)
             {
-                NativeMethods.d(value);
+                NativeMethods.ClosePage(value);
                 this.page = null;
             }
         }
@@ -122,7 +122,7 @@ namespace Evviria.PDF.Printing
             void* value = this.page;
             if (value != null)
             {
-                NativeMethods.d(value);
+                NativeMethods.ClosePage(value);
                 this.page = null;
             }
             this.pageList = null;

@@ -11,7 +11,7 @@ namespace Evviria.PDF.Printing
         /// <summary>
         /// FPDF_LoadPage.
         /// </summary>
-        internal static unsafe void* a(void* document, int index)
+        internal static unsafe void* LoadPage(void* document, int index)
         {
             return (void*)Pdfium.FPDF_LoadPage(new IntPtr(document), index);
         }
@@ -19,7 +19,7 @@ namespace Evviria.PDF.Printing
         /// <summary>
         /// FPDF_ClosePage.
         /// </summary>
-        internal static unsafe void d(void* page)
+        internal static unsafe void ClosePage(void* page)
         {
             Pdfium.FPDF_ClosePage(new IntPtr(page));
         }
@@ -27,7 +27,7 @@ namespace Evviria.PDF.Printing
         /// <summary>
         /// FPDF_GetPageHeight.
         /// </summary>
-        internal static unsafe double e(void* page)
+        internal static unsafe double GetPageHeight(void* page)
         {
             return Pdfium.FPDF_GetPageHeight(new IntPtr(page));
         }
@@ -35,7 +35,7 @@ namespace Evviria.PDF.Printing
         /// <summary>
         /// FPDF_GetPageWidth.
         /// </summary>
-        internal static unsafe double f(void* page)
+        internal static unsafe double GetPageWidth(void* page)
         {
             return Pdfium.FPDF_GetPageWidth(new IntPtr(page));
         }
@@ -43,7 +43,7 @@ namespace Evviria.PDF.Printing
         /// <summary>
         /// GetDeviceCaps.
         /// </summary>
-        internal static int a(IntPtr hdc, int index)
+        internal static int GetDeviceCaps(IntPtr hdc, int index)
         {
             return StandInDeviceContext.FromHandle(hdc).GetDeviceCaps(index);
         }
@@ -51,7 +51,7 @@ namespace Evviria.PDF.Printing
         /// <summary>
         /// ResetDC with the DEVMODE.
         /// </summary>
-        internal static void a(IntPtr hdc, DevMode devMode)
+        internal static void ResetDC(IntPtr hdc, DevMode devMode)
         {
             StandInDeviceContext.FromHandle(hdc).ResetDC(devMode);
         }
@@ -59,7 +59,7 @@ namespace Evviria.PDF.Printing
         /// <summary>
         /// StartPage.
         /// </summary>
-        internal static void a(IntPtr hdc)
+        internal static void StartPage(IntPtr hdc)
         {
             StandInDeviceContext.FromHandle(hdc).StartPage();
         }
@@ -67,7 +67,7 @@ namespace Evviria.PDF.Printing
         /// <summary>
         /// EndPage.
         /// </summary>
-        internal static void b(IntPtr hdc)
+        internal static void EndPage(IntPtr hdc)
         {
             StandInDeviceContext.FromHandle(hdc).EndPage();
         }

@@ -119,8 +119,8 @@ namespace Evviria.PDF.Printing
         
         /// <summary>
         /// Resolves paper size, source and scaling for this page, pushes a changed paper setup to
-        /// the device, then brackets the scaling's drawing between NativeMethods.a and
-        /// NativeMethods.b on the printer device context.
+        /// the device, then brackets the scaling's drawing between NativeMethods.StartPage
+        /// and NativeMethods.EndPage on the printer device context.
         /// </summary>
         internal unsafe void Print()
         {
@@ -161,14 +161,14 @@ namespace Evviria.PDF.Printing
             {
                 paperSize.a(this.printJob.PrintOptions.DevMode);
                 paperSource.a(this.printJob.PrintOptions.DevMode);
-                NativeMethods.a(this.printJob.PrinterHdc, this.printJob.PrintOptions.DevMode);
+                NativeMethods.ResetDC(this.printJob.PrinterHdc, this.printJob.PrintOptions.DevMode);
             }
             // The paper setup has to be in place before this call so the new size applies to the
             // page about to be drawn, and before scaling reads the paper size from the device
             // context.
-            NativeMethods.a(this.printJob.PrinterHdc);
+            NativeMethods.StartPage(this.printJob.PrinterHdc);
             scaling.Print(this);
-            NativeMethods.b(this.printJob.PrinterHdc);
+            NativeMethods.EndPage(this.printJob.PrinterHdc);
         }
 
         
