@@ -23,7 +23,7 @@ internal partial class BookmarkPane: System.Windows.Forms.UserControl
         {
             viewer = pdfViewer;
             navigationPanel = pdfNavigationPanel;
-            a();
+            InitializeComponent();
             succeeded = true;
         }
         finally
@@ -62,7 +62,7 @@ internal partial class BookmarkPane: System.Windows.Forms.UserControl
 
     internal void HandleLayoutChanged(object sender, System.EventArgs e)
     {
-        a(sender, e);
+        FitScrollBars(sender, e);
     }
 
 
@@ -124,7 +124,7 @@ internal partial class BookmarkPane: System.Windows.Forms.UserControl
     /// Builds the bookmark panel and its scroll bars; the vertical bar always shows (at the left
     /// when right to left), as the right-to-left position in HandleHorizontalScroll counts on it.
     /// </summary>
-    private void a()
+    private void InitializeComponent()
     {
         this.BackColor = System.Drawing.Color.White;
         bookmarkPanel = new BookmarkPanel(this, viewer);
@@ -144,7 +144,7 @@ internal partial class BookmarkPane: System.Windows.Forms.UserControl
     /// <summary>
     /// Fits the scroll bars to the nodes' extent and places the panel for the current offsets.
     /// </summary>
-    private void a(object sender, System.EventArgs e)
+    private void FitScrollBars(object sender, System.EventArgs e)
     {
         bookmarkPanel.LayOutNodes();
         System.Drawing.Size content = bookmarkPanel.ContentSize;
