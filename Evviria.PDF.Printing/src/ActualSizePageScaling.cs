@@ -115,10 +115,10 @@ namespace Evviria.PDF.Printing
             // When Rotated is set, the unturned page is drawn with rotation 2 instead of 0.
             if (printJobPage.InheritedOrientation.Rotated)
             {
-                InputPdf.a(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, 2, flags);
+                InputPdf.RenderPage(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, 2, flags);
                 return;
             }
-            InputPdf.a(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, 0, flags);
+            InputPdf.RenderPage(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, 0, flags);
         }
         
         
@@ -179,7 +179,7 @@ namespace Evviria.PDF.Printing
                 // becomes 2 and 3 wraps to 1.
                 rotation = (rotation + 2) % 4;
             }
-            InputPdf.a(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, rotation, flags);
+            InputPdf.RenderPage(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, rotation, flags);
         }
     }
 }

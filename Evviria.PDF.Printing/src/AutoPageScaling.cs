@@ -243,7 +243,7 @@ namespace Evviria.PDF.Printing
             {
                 rotation = (rotation + 2) % 4;
             }
-            InputPdf.a(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, rotation, flags);
+            InputPdf.RenderPage(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, rotation, flags);
         }
         
         
@@ -296,7 +296,7 @@ namespace Evviria.PDF.Printing
             {
                 rotation = (rotation + 2) % 4;
             }
-            InputPdf.a(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, rotation, flags);
+            InputPdf.RenderPage(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, rotation, flags);
         }
         
         
@@ -367,7 +367,7 @@ namespace Evviria.PDF.Printing
             {
                 rotation = (rotation + 2) % 4;
             }
-            InputPdf.a(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, scaledWidth, scaledHeight, rotation, flags);
+            InputPdf.RenderPage(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, scaledWidth, scaledHeight, rotation, flags);
         }
         
         
@@ -431,7 +431,7 @@ namespace Evviria.PDF.Printing
             {
                 rotation = (rotation + 2) % 4;
             }
-            InputPdf.a(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, scaledWidth, scaledHeight, rotation, flags);
+            InputPdf.RenderPage(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, scaledWidth, scaledHeight, rotation, flags);
         }
 
         private bool autoExpand;

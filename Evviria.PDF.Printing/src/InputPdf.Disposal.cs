@@ -7,11 +7,11 @@ namespace Evviria.PDF.Printing
     public partial class InputPdf : IDisposable
     {
         /// <summary>
-        /// Explicit disposal and finalization both end up in b().
+        /// Explicit disposal and finalization both end up in CloseDocument().
         /// </summary>
         private void Release()
         {
-            this.b();
+            this.CloseDocument();
         }
 
         public InputPdfPageList Pages
@@ -103,7 +103,7 @@ namespace Evviria.PDF.Printing
             }
             else
             {
-                this.b();
+                this.CloseDocument();
             }
         }
         

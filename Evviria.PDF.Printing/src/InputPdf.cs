@@ -43,7 +43,7 @@ namespace Evviria.PDF.Printing
         /// <summary>
         /// Closes the pages, then the document. A second call does nothing.
         /// </summary>
-        private unsafe void b()
+        private unsafe void CloseDocument()
         {
             if (this.document != null)
             {
@@ -63,7 +63,7 @@ namespace Evviria.PDF.Printing
         /// </summary>
         /// <param name="rotation">0 to 3 quarter turns clockwise.</param>
         /// <param name="flags">1 prints annotations (FPDF_ANNOT).</param>
-        internal static unsafe void a(IntPtr hdc, void* page, int x, int y, int width, int height, int rotation, int flags)
+        internal static unsafe void RenderPage(IntPtr hdc, void* page, int x, int y, int width, int height, int rotation, int flags)
         {
             using (Bitmap bitmap = Pdfium.RenderPage(new IntPtr(page), width, height, rotation, flags))
             {
