@@ -114,7 +114,7 @@ internal partial class BookmarkPane: System.Windows.Forms.UserControl
             // is swallowed.
             Evviria.PDF.Viewer.PdfViewer pdfViewer = viewer;
             if (pdfViewer != null)
-                pdfViewer.a(ex);
+                pdfViewer.ReportException(ex);
         }
     }
 

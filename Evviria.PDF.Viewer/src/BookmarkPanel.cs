@@ -171,7 +171,7 @@ internal class BookmarkPanel : Panel
         }
         catch (Exception ex)
         {
-            viewer.a(ex);
+            viewer.ReportException(ex);
         }
     }
 }

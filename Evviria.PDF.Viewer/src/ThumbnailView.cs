@@ -83,7 +83,7 @@ internal class ThumbnailView : FlowLayoutPanel
         }
         catch (Exception ex)
         {
-            viewer.a(ex);
+            viewer.ReportException(ex);
         }
     }
 

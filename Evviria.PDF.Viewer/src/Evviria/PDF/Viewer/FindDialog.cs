@@ -47,7 +47,7 @@ namespace Evviria.PDF.Viewer
             }
             catch (Exception ex)
             {
-                viewer.GetMyPdfException(ex);
+                viewer.RaiseExceptionOccurred(ex);
             }
         }
     }

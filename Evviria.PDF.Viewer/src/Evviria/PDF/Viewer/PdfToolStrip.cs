@@ -266,7 +266,7 @@ namespace Evviria.PDF.Viewer
         private void OpenFile_Click(object sender, EventArgs e)
         {
             // This handler and the ones below route exceptions to the attached viewer's
-            // GetMyPdfException. With no viewer attached, the exception is dropped silently.
+            // RaiseExceptionOccurred. With no viewer attached, the exception is dropped silently.
             PdfViewer pdfViewer = null;
             try
             {
@@ -283,7 +283,7 @@ namespace Evviria.PDF.Viewer
                 pdfViewer = associatedPdfViewer;
                 if (null != pdfViewer)
                 {
-                    pdfViewer.GetMyPdfException(ex);
+                    pdfViewer.RaiseExceptionOccurred(ex);
                 }
             }
         }
@@ -312,7 +312,7 @@ namespace Evviria.PDF.Viewer
                 pdfViewer = associatedPdfViewer;
                 if (null != pdfViewer)
                 {
-                    pdfViewer.GetMyPdfException(ex);
+                    pdfViewer.RaiseExceptionOccurred(ex);
                 }
             }
         }
@@ -340,7 +340,7 @@ namespace Evviria.PDF.Viewer
                 pdfViewer = associatedPdfViewer;
                 if (null != pdfViewer)
                 {
-                    pdfViewer.GetMyPdfException(ex);
+                    pdfViewer.RaiseExceptionOccurred(ex);
                 }
             }
         }
@@ -368,13 +368,13 @@ namespace Evviria.PDF.Viewer
                 pdfViewer = associatedPdfViewer;
                 if (null != pdfViewer)
                 {
-                    pdfViewer.GetMyPdfException(ex);
+                    pdfViewer.RaiseExceptionOccurred(ex);
                 }
             }
         }
 
         /// <summary>
-        /// Runs an action on the associated viewer; an exception goes to its GetMyPdfException.
+        /// Runs an action on the associated viewer; an exception goes to its RaiseExceptionOccurred.
         /// </summary>
         /// <param name="action">The action.</param>
         private void CallViewer(Action<PdfViewer> action)
@@ -389,7 +389,7 @@ namespace Evviria.PDF.Viewer
             }
             catch (Exception ex)
             {
-                pdfViewer.GetMyPdfException(ex);
+                pdfViewer.RaiseExceptionOccurred(ex);
             }
         }
 
@@ -1424,7 +1424,7 @@ namespace Evviria.PDF.Viewer
                 pdfViewer = associatedPdfViewer;
                 if (null != pdfViewer)
                 {
-                    pdfViewer.GetMyPdfException(ex);
+                    pdfViewer.RaiseExceptionOccurred(ex);
                 }
             }
         }

@@ -257,7 +257,7 @@ namespace Evviria.PDF.Viewer
             }
             catch (Exception ex)
             {
-                GetMyPdfException(ex);
+                RaiseExceptionOccurred(ex);
             }
         }
 
@@ -477,7 +477,7 @@ namespace Evviria.PDF.Viewer
         /// <summary>
         /// Raises ExceptionOccurred with the exception.
         /// </summary>
-        internal void GetMyPdfException(Exception ex)
+        internal void RaiseExceptionOccurred(Exception ex)
         {
             if (ExceptionOccurred != null)
             {
@@ -486,19 +486,19 @@ namespace Evviria.PDF.Viewer
         }
 
         /// <summary>
-        /// Forwards to GetMyPdfException.
+        /// Forwards to RaiseExceptionOccurred.
         /// </summary>
         internal void SetOwnerExceptionMsg(Exception ex)
         {
-            GetMyPdfException(ex);
+            RaiseExceptionOccurred(ex);
         }
 
         /// <summary>
-        /// Forwards to GetMyPdfException.
+        /// Forwards to RaiseExceptionOccurred.
         /// </summary>
-        internal void a(Exception ex)
+        internal void ReportException(Exception ex)
         {
-            GetMyPdfException(ex);
+            RaiseExceptionOccurred(ex);
         }
 
         /// <summary>
