@@ -58,7 +58,7 @@ namespace Evviria.PDF.Printing
         /// <summary>
         /// Writes this paper into the DEVMODE.
         /// </summary>
-        internal void a(DevMode devMode)
+        internal void ApplyTo(DevMode devMode)
         {
             devMode.PaperSize = this.code;
             devMode.PaperWidth = this.width;
@@ -68,7 +68,7 @@ namespace Evviria.PDF.Printing
         /// <summary>
         /// Tells whether the DEVMODE holds another paper.
         /// </summary>
-        internal bool b(DevMode devMode)
+        internal bool DiffersFrom(DevMode devMode)
         {
             return devMode.PaperSize != this.code || devMode.PaperWidth != this.width || devMode.PaperLength != this.height;
         }

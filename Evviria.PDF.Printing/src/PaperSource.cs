@@ -13,7 +13,7 @@ namespace Evviria.PDF.Printing
         /// <summary>
         /// Writes this source into the DEVMODE.
         /// </summary>
-        internal void a(DevMode devMode)
+        internal void ApplyTo(DevMode devMode)
         {
             devMode.DefaultSource = this.code;
         }
@@ -21,7 +21,7 @@ namespace Evviria.PDF.Printing
         /// <summary>
         /// Tells whether the DEVMODE holds another source.
         /// </summary>
-        internal bool b(DevMode devMode)
+        internal bool DiffersFrom(DevMode devMode)
         {
             return devMode.DefaultSource != this.code;
         }

@@ -155,12 +155,12 @@ namespace Evviria.PDF.Printing
                 scaling = this.printJob.PrintOptions.Scaling;
             }
             // The device mode is rewritten and reapplied only when either setting reports through
-            // b() that it differs. Otherwise the device keeps its current setup. Both values are
+            // DiffersFrom that it differs. Otherwise the device keeps its current setup. Both values are
             // written even if only one differs.
-            if (paperSize.b(this.printJob.PrintOptions.DevMode) || paperSource.b(this.printJob.PrintOptions.DevMode))
+            if (paperSize.DiffersFrom(this.printJob.PrintOptions.DevMode) || paperSource.DiffersFrom(this.printJob.PrintOptions.DevMode))
             {
-                paperSize.a(this.printJob.PrintOptions.DevMode);
-                paperSource.a(this.printJob.PrintOptions.DevMode);
+                paperSize.ApplyTo(this.printJob.PrintOptions.DevMode);
+                paperSource.ApplyTo(this.printJob.PrintOptions.DevMode);
                 NativeMethods.ResetDC(this.printJob.PrinterHdc, this.printJob.PrintOptions.DevMode);
             }
             // The paper setup has to be in place before this call so the new size applies to the
