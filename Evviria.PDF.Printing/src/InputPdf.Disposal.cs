@@ -27,7 +27,7 @@ namespace Evviria.PDF.Printing
         /// Exposes the raw native pointers to the rest of the library. Nothing here pins or counts
         /// them, so they are only usable while this document is not released.
         /// </summary>
-        internal unsafe global::s* DocInfo
+        internal unsafe global::DocumentInfo* DocInfo
         {
             get
             {
@@ -44,7 +44,7 @@ namespace Evviria.PDF.Printing
             }
         }
 
-        private unsafe global::s* docInfo;
+        private unsafe global::DocumentInfo* docInfo;
 
         private unsafe byte* data;
 

@@ -1,6 +1,6 @@
 /// <summary>
 /// The native document info record that InputPdf.DocInfo points at. Nothing reads it.
 /// </summary>
-internal struct s
+internal struct DocumentInfo
 {
 }
