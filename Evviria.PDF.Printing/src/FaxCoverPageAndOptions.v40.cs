@@ -286,7 +286,7 @@ namespace Evviria.PDF.Printing
         /// <summary>
         /// Each concrete cover page writes its own name into the native cover page structure.
         /// </summary>
-        internal abstract unsafe void SetCoverPageName(at* faxCoverPageInfo);
+        internal abstract unsafe void SetCoverPageName(_FaxCoverPageInfo* faxCoverPageInfo);
         
         private string recipientName;
         private string recipientFaxNumber;
