@@ -1,5 +1,6 @@
-// 003's copies of FaxCoverPage and FaxOptions, moved here unchanged and left out of the build
-// (Evviria.PDF.Printing.csproj removes this file): 002's versions are the ones built.
+// Second copies of FaxCoverPage and FaxOptions from another version, moved here unchanged and left
+// out of the build (Evviria.PDF.Printing.csproj removes this file): FaxCoverPage.cs and
+// FaxOptions.cs are the ones built.
 using System;
 
 namespace Evviria.PDF.Printing
