@@ -1,0 +1,8 @@
+namespace Evviria.PDF.Viewer
+{
+	public enum DialogType
+	{
+		FileOpenDialog,
+		PrintDialog
+	}
+}

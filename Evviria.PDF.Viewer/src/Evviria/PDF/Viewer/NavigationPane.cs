@@ -1,0 +1,9 @@
+namespace Evviria.PDF.Viewer
+{
+	public enum NavigationPane
+	{
+		None,
+		Bookmark,
+		PageThumbnail
+	}
+}

@@ -1,0 +1,11 @@
+namespace Evviria.PDF.Viewer
+{
+	public enum Zoom
+	{
+		FitPage,
+		FitWidth,
+		FitHeight,
+		ActualSize,
+		ZoomPercent
+	}
+}
