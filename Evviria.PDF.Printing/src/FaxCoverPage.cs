@@ -25,7 +25,7 @@ namespace Evviria.PDF.Printing
         /// structure frees nothing twice. The caller must pass a valid pointer, and every non-zero
         /// field must hold a buffer that Marshal.FreeHGlobal can release.
         /// </summary>
-        internal unsafe void SetFaxCoverPageInfo(_FaxCoverPageInfo* faxCoverPageInfo)
+        internal unsafe void FreeFaxCoverPageInfo(_FaxCoverPageInfo* faxCoverPageInfo)
         {
             // The page name is freed without the zero check the other fields use.
             // Marshal.FreeHGlobal does nothing for a zero pointer, so this field must be either
@@ -436,14 +436,14 @@ namespace Evviria.PDF.Printing
 
         /// <summary>
         /// Each concrete cover page type writes its own page name into the structure. The value
-        /// stored in pageName must be zero or an HGlobal buffer, because SetFaxCoverPageInfo frees
+        /// stored in pageName must be zero or an HGlobal buffer, because FreeFaxCoverPageInfo frees
         /// it without checking.
         /// </summary>
         internal abstract unsafe void SetCoverPageName(_FaxCoverPageInfo* faxCoverPageInfo);
 
         /// <summary>
         /// Fills the structure's fields, all but the page name, with HGlobal copies of the
-        /// properties (zero for a null one); SetFaxCoverPageInfo frees them.
+        /// properties (zero for a null one); FreeFaxCoverPageInfo frees them.
         /// </summary>
         internal unsafe void GetFaxCoverPageInfo(_FaxCoverPageInfo* faxCoverPageInfo)
         {

@@ -161,7 +161,7 @@ namespace Evviria.PDF.Printing
 
         /// <summary>
         /// Fills the structure with HGlobal copies of the options (zero for a null one);
-        /// SetFaxOptions frees them. Nothing gives a TSID, so it stays zero.
+        /// FreeFaxOptions frees them. Nothing gives a TSID, so it stays zero.
         /// </summary>
         internal unsafe void GetFaxOptions(_FaxOptions* faxOptions)
         {
@@ -177,7 +177,7 @@ namespace Evviria.PDF.Printing
         /// Frees the native string buffers in the options structure and zeros each field, so a
         /// second call releases nothing twice. It reads none of this object's fields.
         /// </summary>
-        internal unsafe void SetFaxOptions(_FaxOptions* faxOptions)
+        internal unsafe void FreeFaxOptions(_FaxOptions* faxOptions)
         {
 
             // Optional fields are freed only when non-zero, and are cleared afterwards.

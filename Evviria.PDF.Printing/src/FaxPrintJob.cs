@@ -327,7 +327,7 @@ namespace Evviria.PDF.Printing
             }
             finally
             {
-                _faxOptions.SetFaxOptions(&faxOptions);
+                _faxOptions.FreeFaxOptions(&faxOptions);
             }
         }
 
@@ -348,7 +348,7 @@ namespace Evviria.PDF.Printing
                 }
                 finally
                 {
-                    coverPage.SetFaxCoverPageInfo(&coverPageInfo);
+                    coverPage.FreeFaxCoverPageInfo(&coverPageInfo);
                 }
             }
         }

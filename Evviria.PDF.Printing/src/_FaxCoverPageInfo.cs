@@ -4,7 +4,7 @@ namespace Evviria.PDF.Printing
 {
     /// <summary>
     /// The cover page info handed to the fax service: pointers to HGlobal Unicode strings, zero
-    /// where not given. FaxCoverPage.SetFaxCoverPageInfo frees them. Long, since a pointer of this
+    /// where not given. FaxCoverPage.FreeFaxCoverPageInfo frees them. Long, since a pointer of this
     /// 64-bit build need not fit in an int.
     /// </summary>
     [StructLayout(LayoutKind.Sequential)]

@@ -4,7 +4,7 @@ namespace Evviria.PDF.Printing
 {
     /// <summary>
     /// The fax print info handed to the fax service: pointers to HGlobal Unicode strings, zero
-    /// where not given. FaxOptions.SetFaxOptions frees them. Long, since a pointer of this
+    /// where not given. FaxOptions.FreeFaxOptions frees them. Long, since a pointer of this
     /// 64-bit build need not fit in an int.
     /// </summary>
     [StructLayout(LayoutKind.Sequential)]

@@ -86,8 +86,8 @@ namespace Evviria.PDF.Printing.Tests
                 Assert.True(info.pageName != 0 && info.note != 0 && options.recipientNumber != 0);
                 for (int free = 0; free < 2; free++)
                 {
-                    job.FaxOptions.SetFaxOptions(&options);
-                    coverPage.SetFaxCoverPageInfo(&info);
+                    job.FaxOptions.FreeFaxOptions(&options);
+                    coverPage.FreeFaxCoverPageInfo(&info);
                     Assert.Equal(default(_FaxOptions), options);
                     Assert.Equal(default(_FaxCoverPageInfo), info);
                 }
