@@ -137,6 +137,6 @@ internal partial class ThumbnailPanel
     {
         Point point = this.PointToClient(Control.MousePosition);
         if (this.Visible && m_control != null && this.ClientRectangle.Contains(point))
-            m_backButton_MouseWheel(this, new MouseEventArgs(e.Button, e.Clicks, point.X, point.Y, e.Delta));
+            ThumbnailPanel_MouseWheel(this, new MouseEventArgs(e.Button, e.Clicks, point.X, point.Y, e.Delta));
     }
 }

@@ -64,7 +64,7 @@ internal class ThumbnailView : FlowLayoutPanel
     /// <summary>
     /// Scrolls one row of thumbnails per wheel notch.
     /// </summary>
-    internal void SetHotSpot(MouseEventArgs e)
+    internal void ScrollByWheel(MouseEventArgs e)
     {
         int y = -this.AutoScrollPosition.Y - Math.Sign(e.Delta) * (iconSize.Height + 6);
         this.AutoScrollPosition = new Point(-this.AutoScrollPosition.X, Math.Max(0, y));
@@ -96,7 +96,7 @@ internal class ThumbnailView : FlowLayoutPanel
 
     private void Thumbnail_MouseWheel(object sender, MouseEventArgs e)
     {
-        SetHotSpot(e);
+        ScrollByWheel(e);
     }
 
     protected override void Dispose(bool disposing)

@@ -231,7 +231,7 @@ internal partial class ThumbnailPanel : System.Windows.Forms.UserControl
         #endregion
 
         // add mouse wheel event
-        this.MouseWheel += new MouseEventHandler(m_backButton_MouseWheel);
+        this.MouseWheel += new MouseEventHandler(ThumbnailPanel_MouseWheel);
 
         #region Create and Set back button & color.
         m_btnShrink = new System.Windows.Forms.Button();
@@ -436,7 +436,7 @@ internal partial class ThumbnailPanel : System.Windows.Forms.UserControl
         try
         {
             if (m_thumbnailView != null)
-                m_thumbnailView.SetHotSpot(e);
+                m_thumbnailView.ScrollByWheel(e);
         }
         catch (Exception ex)
         {
@@ -460,8 +460,8 @@ internal partial class ThumbnailPanel : System.Windows.Forms.UserControl
         }
     }
 
-    //button scroll event
-    private void m_backButton_MouseWheel(object sender, MouseEventArgs e)
+    //panel scroll event
+    private void ThumbnailPanel_MouseWheel(object sender, MouseEventArgs e)
     {
         try
         {
