@@ -412,7 +412,7 @@ namespace Evviria.PDF.Printing
                 for (int index = 0; index < _inputPdfsToDispose.Count; index++)
                 {
                     // Null entries are skipped, since items can also arrive through
-                    // InputputPdfToDispose.
+                    // InputPdfsToDispose.
                     if (_inputPdfsToDispose[index] != null)
                     {
                         _inputPdfsToDispose[index].Dispose();
@@ -620,7 +620,7 @@ namespace Evviria.PDF.Printing
         /// Created on first use, because the constructors that take an InputPdf never create the
         /// list. Anything added here is disposed with the job.
         /// </summary>
-        internal List<InputPdf> InputputPdfToDispose
+        internal List<InputPdf> InputPdfsToDispose
         {
             get
             {
