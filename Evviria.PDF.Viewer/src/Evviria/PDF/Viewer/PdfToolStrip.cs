@@ -238,7 +238,7 @@ namespace Evviria.PDF.Viewer
                 SetToolStripButtonChecked(PdfToolStripFunctionality.Pan, false);
                 SetToolStripButtonChecked(PdfToolStripFunctionality.TextSelection, false);
                 SetToolStripButtonChecked(PdfToolStripFunctionality.MarqueeZoom, false);
-                SetReturnValue(false);
+                SetItemsEnabled(false);
                 // Each unsubscription mirrors a subscription in AddEvent. Any event added there
                 // must also be removed here, or the viewer keeps this toolbar alive and keeps
                 // calling it.
@@ -555,7 +555,7 @@ namespace Evviria.PDF.Viewer
 
         private void OnPdfDocumentOpened(object sender, EventArgs e)
         {
-            SetReturnValue(true);
+            SetItemsEnabled(true);
             totalPagesLabel.Text = "/ " + associatedPdfViewer.PageCount;
             OnPageChanged(sender, e);
             OnCursorModeChanged(sender, e);
@@ -566,7 +566,7 @@ namespace Evviria.PDF.Viewer
 
         private void OnPdfDocumentClosed(object sender, EventArgs e)
         {
-            SetReturnValue(false);
+            SetItemsEnabled(false);
             openFileButton.Enabled = true;
         }
 
@@ -626,7 +626,7 @@ namespace Evviria.PDF.Viewer
         /// emptied.
         /// </summary>
         /// <param name="value"><c>true</c> to enable.</param>
-        private void SetReturnValue(bool value)
+        private void SetItemsEnabled(bool value)
         {
             foreach (ToolStripItem item in toolStrip.Items)
             {
@@ -712,13 +712,13 @@ namespace Evviria.PDF.Viewer
             toolStripButtonsMap = new Dictionary<PdfToolStripFunctionality, ToolStripButtons>();
             correspondedMethods = new Dictionary<PdfToolStripFunctionality, System.EventHandler>();
             CreateCorrespondedMethodsSortedList();
-            InitializeComponentPart2();
+            InitializeItems();
         }
 
         /// <summary>
         /// Creates and lays out the tool strip items.
         /// </summary>
-        private void InitializeComponentPart2()
+        private void InitializeItems()
         {
             #region GUI
 
@@ -1176,9 +1176,9 @@ namespace Evviria.PDF.Viewer
             this.SetLanguage();
             #endregion
 
-            // SetReturnValue(false) runs both at startup and on detach, so a new toolbar starts in
+            // SetItemsEnabled(false) runs both at startup and on detach, so a new toolbar starts in
             // the same state as one whose viewer has been removed.
-            SetReturnValue(false);
+            SetItemsEnabled(false);
             this.ResumeLayout();
         }
 
