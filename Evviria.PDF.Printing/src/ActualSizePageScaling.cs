@@ -110,7 +110,7 @@ namespace Evviria.PDF.Printing
             int flags = 0;
             if (printJobPage.InheritedPrintAnnotations)
             {
-                flags = 1;
+                flags = Pdfium.FPDF_ANNOT;
             }
             // When Rotated is set, the unturned page is drawn with rotation 2 instead of 0.
             if (printJobPage.InheritedOrientation.Rotated)
@@ -171,7 +171,7 @@ namespace Evviria.PDF.Printing
             int flags = 0;
             if (printJobPage.InheritedPrintAnnotations)
             {
-                flags = 1;
+                flags = Pdfium.FPDF_ANNOT;
             }
             if (printJobPage.InheritedOrientation.Rotated)
             {

@@ -237,7 +237,7 @@ namespace Evviria.PDF.Printing
             int flags = 0;
             if (printJobPage.InheritedPrintAnnotations)
             {
-                flags = 1;
+                flags = Pdfium.FPDF_ANNOT;
             }
             if (printJobPage.InheritedOrientation.Rotated)
             {
@@ -290,7 +290,7 @@ namespace Evviria.PDF.Printing
             int flags = 0;
             if (printJobPage.InheritedPrintAnnotations)
             {
-                flags = 1;
+                flags = Pdfium.FPDF_ANNOT;
             }
             if (printJobPage.InheritedOrientation.Rotated)
             {
@@ -361,7 +361,7 @@ namespace Evviria.PDF.Printing
             int flags = 0;
             if (printJobPage.InheritedPrintAnnotations)
             {
-                flags = 1;
+                flags = Pdfium.FPDF_ANNOT;
             }
             if (printJobPage.InheritedOrientation.Rotated)
             {
@@ -425,7 +425,7 @@ namespace Evviria.PDF.Printing
             int flags = 0;
             if (printJobPage.InheritedPrintAnnotations)
             {
-                flags = 1;
+                flags = Pdfium.FPDF_ANNOT;
             }
             if (printJobPage.InheritedOrientation.Rotated)
             {
