@@ -67,8 +67,8 @@ namespace Evviria.PDF.Printing
             int offsetY = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 113);
             int dpiX = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 88);
             int dpiY = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 90);
-            int width = (int)((double)printJobPage.InputPdfPage.Width * (double)dpiX / 72.0);
-            int height = (int)((double)printJobPage.InputPdfPage.Height * (double)dpiY / 72.0);
+            int width = (int)(printJobPage.InputPdfPage.Width * dpiX / 72.0);
+            int height = (int)(printJobPage.InputPdfPage.Height * dpiY / 72.0);
             HorizontalAlign inheritedHorizontalAlign = printJobPage.InheritedHorizontalAlign;
             int x;
             // Positions are measured on the whole paper and then shifted left and up by offsetX
@@ -132,8 +132,8 @@ namespace Evviria.PDF.Printing
             int offsetY = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 113);
             int dpiX = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 88);
             int dpiY = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 90);
-            int width = (int)((double)printJobPage.InputPdfPage.Height * (double)dpiX / 72.0);
-            int height = (int)((double)printJobPage.InputPdfPage.Width * (double)dpiY / 72.0);
+            int width = (int)(printJobPage.InputPdfPage.Height * dpiX / 72.0);
+            int height = (int)(printJobPage.InputPdfPage.Width * dpiY / 72.0);
             HorizontalAlign inheritedHorizontalAlign = printJobPage.InheritedHorizontalAlign;
             int x;
             if (inheritedHorizontalAlign != HorizontalAlign.Left)

@@ -125,8 +125,8 @@ namespace Evviria.PDF.Printing
         /// </summary>
         internal unsafe void PrintNormal(PrintJobPage printJobPage, int paperWidth, int paperHeight, double pageWidth, double pageHeight)
         {
-            int width = (int)((double)NativeMethods.GetDeviceCaps(printJobPage.Hdc, 88) * pageWidth / 72.0);
-            int height = (int)((double)NativeMethods.GetDeviceCaps(printJobPage.Hdc, 90) * pageHeight / 72.0);
+            int width = (int)(NativeMethods.GetDeviceCaps(printJobPage.Hdc, 88) * pageWidth / 72.0);
+            int height = (int)(NativeMethods.GetDeviceCaps(printJobPage.Hdc, 90) * pageHeight / 72.0);
             if (this.scaleTo == ScaleTo.PrintableArea)
             {
                 // Printable-area layouts place the page relative to the printable area's own
@@ -164,8 +164,8 @@ namespace Evviria.PDF.Printing
         internal unsafe void PrintRotated(int rotation, PrintJobPage printJobPage, int paperWidth, int paperHeight, double pageWidth, double pageHeight)
         {
             int dpiX = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 88);
-            int width = (int)((double)dpiX * pageHeight / 72.0);
-            int height = (int)((double)NativeMethods.GetDeviceCaps(printJobPage.Hdc, 90) * pageWidth / 72.0);
+            int width = (int)(dpiX * pageHeight / 72.0);
+            int height = (int)(NativeMethods.GetDeviceCaps(printJobPage.Hdc, 90) * pageWidth / 72.0);
             if (this.scaleTo == ScaleTo.PrintableArea)
             {
                 int printableWidth = NativeMethods.GetDeviceCaps(printJobPage.Hdc, 8);
@@ -312,7 +312,7 @@ namespace Evviria.PDF.Printing
             float sourceHeight = (float)height;
             float scaleY = (float)((double)(float)areaHeight / (double)sourceHeight);
             float scale = scaleX;
-            if ((double)scaleY < (double)scaleX)
+            if (scaleY < scaleX)
             {
                 scale = scaleY;
             }
@@ -382,7 +382,7 @@ namespace Evviria.PDF.Printing
             float sourceHeight = (float)height;
             float scaleY = (float)((double)(float)areaHeight / (double)sourceHeight);
             float scale = scaleX;
-            if ((double)scaleY < (double)scaleX)
+            if (scaleY < scaleX)
             {
                 scale = scaleY;
             }
