@@ -16,10 +16,9 @@ namespace Evviria.PDF.Printing
         /// </summary>
         private unsafe void ReleaseOnFinalize()
         {
-            void* value = this.page;
-            if (value != null)
+            if (this.page != null)
             {
-                NativeMethods.ClosePage(value);
+                NativeMethods.ClosePage(this.page);
                 this.page = null;
             }
             this.pageList = null;
@@ -35,8 +34,7 @@ namespace Evviria.PDF.Printing
                 {
                     // Reading the size opens the native page through FpdfPage if it is not already
                     // open.
-                    double? value = new double?(NativeMethods.GetPageHeight(this.FpdfPage));
-                    this.height = value;
+                    this.height = NativeMethods.GetPageHeight(this.FpdfPage);
                 }
                 return this.height.Value;
             }
@@ -48,8 +46,7 @@ namespace Evviria.PDF.Printing
             {
                 if (this.width == null)
                 {
-                    double? value = new double?(NativeMethods.GetPageWidth(this.FpdfPage));
-                    this.width = value;
+                    this.width = NativeMethods.GetPageWidth(this.FpdfPage);
                 }
                 return this.width.Value;
             }
@@ -87,10 +84,9 @@ namespace Evviria.PDF.Printing
         /// </summary>
         internal unsafe void ClosePage()
         {
-            void* value = this.page;
-            if (value != null)
+            if (this.page != null)
             {
-                NativeMethods.ClosePage(value);
+                NativeMethods.ClosePage(this.page);
                 this.page = null;
             }
         }
@@ -119,10 +115,9 @@ namespace Evviria.PDF.Printing
         
         private unsafe void Release()
         {
-            void* value = this.page;
-            if (value != null)
+            if (this.page != null)
             {
-                NativeMethods.ClosePage(value);
+                NativeMethods.ClosePage(this.page);
                 this.page = null;
             }
             this.pageList = null;

@@ -57,10 +57,9 @@ namespace Evviria.PDF.Printing
         {
             get
             {
-                PrintJobPagePrintOptions options = this.printOptions;
-                if (options != null)
+                if (this.printOptions != null)
                 {
-                    return options.VerticalAlign;
+                    return this.printOptions.VerticalAlign;
                 }
                 return this.printJob.PrintOptions.VerticalAlign;
             }
@@ -71,10 +70,9 @@ namespace Evviria.PDF.Printing
         {
             get
             {
-                PrintJobPagePrintOptions options = this.printOptions;
-                if (options != null)
+                if (this.printOptions != null)
                 {
-                    return options.HorizontalAlign;
+                    return this.printOptions.HorizontalAlign;
                 }
                 return this.printJob.PrintOptions.HorizontalAlign;
             }
@@ -85,10 +83,9 @@ namespace Evviria.PDF.Printing
         {
             get
             {
-                PrintJobPagePrintOptions options = this.printOptions;
-                if (options != null)
+                if (this.printOptions != null)
                 {
-                    return options.Orientation;
+                    return this.printOptions.Orientation;
                 }
                 return this.printJob.PrintOptions.Orientation;
             }
@@ -99,10 +96,9 @@ namespace Evviria.PDF.Printing
             [return: MarshalAs(UnmanagedType.U1)]
             get
             {
-                PrintJobPagePrintOptions options = this.printOptions;
-                if (options != null)
+                if (this.printOptions != null)
                 {
-                    return options.PrintAnnotations;
+                    return this.printOptions.PrintAnnotations;
                 }
                 return this.printJob.PrintOptions.PrintAnnotations;
             }
@@ -125,30 +121,27 @@ namespace Evviria.PDF.Printing
         internal unsafe void Print()
         {
             PaperSize paperSize;
-            PrintJobPagePrintOptions sizeOptions = this.printOptions;
-            if (sizeOptions != null)
+            if (this.printOptions != null)
             {
-                paperSize = sizeOptions.PaperSize;
+                paperSize = this.printOptions.PaperSize;
             }
             else
             {
                 paperSize = this.printJob.PrintOptions.PaperSize;
             }
-            PrintJobPagePrintOptions sourceOptions = this.printOptions;
             PaperSource paperSource;
-            if (sourceOptions != null)
+            if (this.printOptions != null)
             {
-                paperSource = sourceOptions.PaperSource;
+                paperSource = this.printOptions.PaperSource;
             }
             else
             {
                 paperSource = this.printJob.PrintOptions.PaperSource;
             }
-            PrintJobPagePrintOptions scalingOptions = this.printOptions;
             PageScaling scaling;
-            if (scalingOptions != null)
+            if (this.printOptions != null)
             {
-                scaling = scalingOptions.Scaling;
+                scaling = this.printOptions.Scaling;
             }
             else
             {
