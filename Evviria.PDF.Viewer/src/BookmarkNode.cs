@@ -154,8 +154,7 @@ internal partial class BookmarkNode: UserControl
     /// </summary>
     internal void ResetBackColor()
     {
-        Color backColor = Color.White;
-        titleLabel.BackColor = backColor;
+        titleLabel.BackColor = Color.White;
     }
 
     /// <summary>
@@ -181,9 +180,8 @@ internal partial class BookmarkNode: UserControl
         this.Paint -= new PaintEventHandler(this.HandlePaint);
         this.MouseDown -= new MouseEventHandler(this.HandleMouseDown);
         this.KeyDown -= new KeyEventHandler(this.HandleKeyDown);
-        Container container = components;
-        if (container != null)
-            ((IDisposable)container).Dispose();
+        if (components != null)
+            components.Dispose();
     }
 
     /// <summary>

@@ -97,14 +97,12 @@ internal partial class BookmarkPane: System.Windows.Forms.UserControl
                 // 15, panel width 300, LargeChange 100 and offset 20, x = 100 + 20 + 15 - 300 =
                 // -165.
                 int xpos = scrollBarSize - bookmarkPanel.Width;
-                var location = new System.Drawing.Point(horizontalScrollBar.LargeChange + this.scrollOffset + xpos, 0);
-                bookmarkPanel.Location = location;
+                bookmarkPanel.Location = new System.Drawing.Point(horizontalScrollBar.LargeChange + this.scrollOffset + xpos, 0);
             }
             else
             {
                 // Left-to-right: scrolling by 20 shifts the panel 20 pixels left.
-                var location = new System.Drawing.Point(-this.scrollOffset, 0);
-                bookmarkPanel.Location = location;
+                bookmarkPanel.Location = new System.Drawing.Point(-this.scrollOffset, 0);
             }
             bookmarkPanel.LayOutNodes();
         }

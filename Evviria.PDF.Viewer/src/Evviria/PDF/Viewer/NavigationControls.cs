@@ -361,8 +361,7 @@ internal partial class ThumbnailPanel : System.Windows.Forms.UserControl
             m_thumbnailView.Dispose();
             this.m_thumbnailView = null;
 
-            Size bordSize = this.Size;
-            this.CreateThumbnail(bordSize);
+            this.CreateThumbnail(this.Size);
         }
         catch (Exception ex)
         {
@@ -391,8 +390,7 @@ internal partial class ThumbnailPanel : System.Windows.Forms.UserControl
             m_thumbnailView.Dispose();
             this.m_thumbnailView = null;
 
-            Size bordSize = this.Size;
-            this.CreateThumbnail(bordSize);
+            this.CreateThumbnail(this.Size);
         }
         catch (Exception ex)
         {

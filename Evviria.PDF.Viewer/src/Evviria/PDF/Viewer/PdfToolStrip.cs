@@ -657,10 +657,9 @@ namespace Evviria.PDF.Viewer
             // This converts a zoom factor to a percent and rounds it by size. Below 10% it keeps 2
             // decimals, between 10 and 100 it keeps 1, otherwise none. For example, 0.07234 gives
             // 7.23, 0.4567 gives 45.7, and 1.2549 gives 125.
-            double tempValue = 0;
             // The multiplication is done in double, so float error in zoomValue is not made worse
             // before rounding.
-            tempValue = zoomValue * 100d;
+            double tempValue = zoomValue * 100d;
             if (tempValue < 10)
             {
                 zoomValue = (float)Math.Round(tempValue, 2);
