@@ -152,7 +152,7 @@ internal partial class BookmarkNode: UserControl
     /// <summary>
     /// Only the title label is reset to white; the control's own background is left unchanged.
     /// </summary>
-    internal void ResetBackColor()
+    internal void ResetTitleBackColor()
     {
         titleLabel.BackColor = Color.White;
     }

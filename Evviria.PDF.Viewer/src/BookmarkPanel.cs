@@ -135,7 +135,7 @@ internal class BookmarkPanel : Panel
     {
         if (selectedNode != null)
         {
-            selectedNode.ResetBackColor();
+            selectedNode.ResetTitleBackColor();
             selectedNode.Invalidate();
         }
         selectedNode = node;
