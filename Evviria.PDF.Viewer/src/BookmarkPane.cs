@@ -56,7 +56,7 @@ internal partial class BookmarkPane: System.Windows.Forms.UserControl
     {
         get
         {
-            return 15;
+            return scrollBarSize;
         }
     }
 
