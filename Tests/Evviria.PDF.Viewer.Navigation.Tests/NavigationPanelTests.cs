@@ -73,7 +73,7 @@ public class NavigationPanelTests : IDisposable
     [Fact]
     public void ThumbnailPerPageGoesToItsPageAndMarksIt()
     {
-        panel.BookmarkControl.ThumbnailButton.PerformClick();
+        panel.NavigationIcons.ThumbnailButton.PerformClick();
         Application.DoEvents();
         Assert.Equal(NavigationPane.PageThumbnail, panel.VisibleNavigationPane);
         Control[] thumbnails = Frame.ThumbnailView.Controls.Cast<Control>().ToArray();
@@ -86,7 +86,7 @@ public class NavigationPanelTests : IDisposable
     [Fact]
     public void EnlargeAndReduceStepUntilTheirLimits()
     {
-        panel.BookmarkControl.ThumbnailButton.PerformClick();
+        panel.NavigationIcons.ThumbnailButton.PerformClick();
         MenuItem enlarge = Field<MenuItem>(Frame, "m_increaseThumbnailSize");
         MenuItem reduce = Field<MenuItem>(Frame, "m_decreaseThumbnailSize");
         foreach (var step in new[] { Tuple.Create(enlarge, 1.2), Tuple.Create(reduce, 0.8) })
@@ -111,8 +111,8 @@ public class NavigationPanelTests : IDisposable
         ((Button)Frame.Controls.Find("RestoreButton", false)[0]).PerformClick();
         Application.DoEvents();
         Assert.False(Frame.Visible);
-        Assert.Equal(panel.BookmarkControl.Width, panel.Width);
-        panel.BookmarkControl.BookmarkButton.PerformClick();
+        Assert.Equal(panel.NavigationIcons.Width, panel.Width);
+        panel.NavigationIcons.BookmarkButton.PerformClick();
         Application.DoEvents();
         Assert.True(Frame.Visible);
         Assert.Equal(width, panel.Width);

@@ -42,7 +42,7 @@ namespace Evviria.PDF.Viewer
 
         private System.Resources.ResourceManager rm;
 
-        internal ViewOptions m_bookmarkControl;
+        internal ViewOptions m_navigationIcons;
 
         internal ThumbnailPanel m_pageThumbnailControl;
 
@@ -131,9 +131,9 @@ namespace Evviria.PDF.Viewer
             set { m_ExpandWindowWidth = value; }
         }
 
-        internal ViewOptions BookmarkControl
+        internal ViewOptions NavigationIcons
         {
-            get { return m_bookmarkControl; }
+            get { return m_navigationIcons; }
         }
 
         internal ThumbnailPanel ThumbnailControl
@@ -290,7 +290,7 @@ namespace Evviria.PDF.Viewer
             if (pdfViewer == null)
                 return;
             m_PDFReader = pdfViewer;
-            m_pageThumbnailControl = new ThumbnailPanel(pdfViewer, m_bookmarkControl, this);
+            m_pageThumbnailControl = new ThumbnailPanel(pdfViewer, m_navigationIcons, this);
             m_pageThumbnailControl.Dock = DockStyle.Fill;
             m_pageThumbnailControl.RestoreRequested += new ThumbnailPanel.RestoreRequestedHandler(this.PageThumbnailControl_RestoreRequested);
             this.Controls.Add(m_pageThumbnailControl);
@@ -304,10 +304,10 @@ namespace Evviria.PDF.Viewer
         {
             rm = PdfViewer.RetrieveResourceManager();
             m_ExpandWindowWidth = 240;
-            m_bookmarkControl = new ViewOptions(rm);
-            m_bookmarkControl.BookmarkButton.Click += new EventHandler(this.NavigationIcon_Click);
-            m_bookmarkControl.ThumbnailButton.Click += new EventHandler(this.NavigationIcon_Click);
-            this.Controls.Add(m_bookmarkControl);
+            m_navigationIcons = new ViewOptions(rm);
+            m_navigationIcons.BookmarkButton.Click += new EventHandler(this.NavigationIcon_Click);
+            m_navigationIcons.ThumbnailButton.Click += new EventHandler(this.NavigationIcon_Click);
+            this.Controls.Add(m_navigationIcons);
             this.Width = m_ExpandWindowWidth;
             this.Load += new EventHandler(this.PdfNavigationPanel_Load);
             this.RightToLeftChanged += new EventHandler(this.PdfNavigationPanel_RightToLeftChanged);
@@ -321,7 +321,7 @@ namespace Evviria.PDF.Viewer
         /// </summary>
         private void RedrawNavigationIcons()
         {
-            m_bookmarkControl.Visible = m_bShowNavigationIconsOnExpand || !m_bExpanded;
+            m_navigationIcons.Visible = m_bShowNavigationIconsOnExpand || !m_bExpanded;
         }
 
         /// <summary>
@@ -376,10 +376,10 @@ namespace Evviria.PDF.Viewer
             if (bExpand)
             {
                 m_pageThumbnailControl.SetNavButtonVisible(m_bShowShrinkIcon);
-                this.Width = bNeedLargerWidth ? Math.Max(m_ExpandWindowWidth, ThumbnailPanel.ThumbnailSize.Width + m_bookmarkControl.Width + 40) : m_ExpandWindowWidth;
+                this.Width = bNeedLargerWidth ? Math.Max(m_ExpandWindowWidth, ThumbnailPanel.ThumbnailSize.Width + m_navigationIcons.Width + 40) : m_ExpandWindowWidth;
             }
             else
-                this.Width = m_bookmarkControl.Width;
+                this.Width = m_navigationIcons.Width;
         }
 
         private void CleanCode()
@@ -402,7 +402,7 @@ namespace Evviria.PDF.Viewer
         /// </summary>
         private void ReDrawPanels()
         {
-            m_bookmarkControl.Dock = this.RightToLeft == RightToLeft.Yes ? DockStyle.Right : DockStyle.Left;
+            m_navigationIcons.Dock = this.RightToLeft == RightToLeft.Yes ? DockStyle.Right : DockStyle.Left;
             RedrawNavigationIcons();
         }
 
