@@ -1252,7 +1252,7 @@ namespace Evviria.PDF.Viewer
             this.fitHeightMenuItem.Name = "FitHeight";
 
             // 
-            // ltoolStripSeparator1
+            // zoomLevelsSeparator
             // 
             this.zoomLevelsSeparator.Size = new System.Drawing.Size(149, 6);
 
@@ -1457,7 +1457,7 @@ namespace Evviria.PDF.Viewer
         }
 
         /// <summary>
-        /// Sets the ToolStripButton to PdfToolStripFunctionality2ToolStripButtonMapper instance
+        /// Sets the ToolStripButton to toolStripButtonsMap
         /// </summary>
         /// <param name="pdfToolStripFunctionality">PdfToolStripFunctionality</param>
         /// <param name="toolStripButton">ToolStripButton to be added</param>
